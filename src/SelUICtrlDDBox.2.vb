@@ -14,6 +14,17 @@ Partial Public Class SelUICtrlDDBox
 
 #Region "Constant and Member variables"
 
+    ' Height of the one-row control: the value help button is cMAX_HEIGHT square at x=107 of 128.
+    Private Const cMAX_HEIGHT As Integer = 21
+    ' Milliseconds a key-press hint stays on the combo.
+    Private Const cAUTO_POP_DELAY As Integer = 5000
+    ' Keys of the blank entry and of a multi-value preselection entry; no value key looks like them.
+    Private Const cNOVALUE As String = "#NOVALUE#"
+    Private Const cPRESEL As String = "#PRESEL#"
+    Private Const cCOLON_SEPARATOR As String = " : "
+    ' Most values or variables listed in the drop-down.
+    Private Const cMAX_HISTORY_COUNT As Integer = 10
+
 #End Region
 
 #Region " Windows Form Designer generated code "
@@ -24,44 +35,6 @@ Partial Public Class SelUICtrlDDBox
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
-    End Sub
-
-#End Region
-
-#Region "Initialize UI Texts,Images,Properties and Help on Load"
-
-    Private Sub SelUICtrlDDBox_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        InitializeTexts()
-        InitializeImages()
-        InitializeProperties()
-        InitHelp()
-    End Sub
-
-#End Region
-
-#Region "Handling Resize Event"
-
-    Private Sub SelUICtrlDDBox_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        ' The height is capped so the combo, button and picture stay on one row.
-        If Me.Height > cMAX_HEIGHT Then
-            Me.Height = cMAX_HEIGHT
-        End If
-    End Sub
-
-#End Region
-
-#Region "Excecute Value Help"
-
-    Private Sub cmdValueHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdValueHelp.Click
-        Me.Cursor = SelUIUtil.DisplayBusy
-        Me.OnValueHelpButtonClick()
-        Me.Cursor = SelUIUtil.DisplayDefault
-    End Sub
-
-    Private Sub picValueHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picValueHelp.Click
-        Me.Cursor = SelUIUtil.DisplayBusy
-        Me.OnValueHelpButtonClick()
-        Me.Cursor = SelUIUtil.DisplayDefault
     End Sub
 
 #End Region
@@ -219,7 +192,6 @@ Partial Public Class SelUICtrlDDBox
         End If
     End Function
 
-
     ''' <summary>
     ''' Handles the event 'DropDown'
     ''' Description: It calls the OnDropDown method and shows an information message if that fails
@@ -248,7 +220,6 @@ Partial Public Class SelUICtrlDDBox
 
 #End Region
 
-
 #Region "Handling Event Lostfocus"
 
     Private Sub cbxValueHelp_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbxValueHelp.LostFocus
@@ -273,7 +244,6 @@ Partial Public Class SelUICtrlDDBox
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub edtValueString_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles edtValueString.LostFocus
-
 
         ' Flush out any pre-existing selections in the variable to ascertain a clean start.
         ' In case of empty strings, this code remove any lingering selections when the text field is now empty.
@@ -315,28 +285,6 @@ Partial Public Class SelUICtrlDDBox
             ' validated.
             iEvents.Handled = False
             RaiseEvent SelectionChanged(Me)
-        End If
-    End Sub
-
-
-    ''' <summary>
-    ''' Validation is marked as required before the early exits, so any text change, typed or not,
-    ''' is validated on LostFocus.
-    ''' </summary>
-    Private Sub cbxValueHelp_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbxValueHelp.TextChanged
-        pValidationRequired = True
-        If Not Me.IsHierEditable AndAlso Not Me.IsVarNodeToResolve Then
-            Exit Sub
-        End If
-        If Me.pIgnoreTextChangedEvent Then
-            Exit Sub
-        End If
-
-        'Set/Unset the Dirty Bit based on whether the Text is manually entered in the combo 
-        If CType(Me.cbxValueHelp, ComboBox).Text = "" Then
-            Me.SetDirty = False
-        Else
-            Me.SetDirty = True
         End If
     End Sub
 
@@ -397,19 +345,6 @@ Partial Public Class SelUICtrlDDBox
 
     End Sub
 
-
-    Private Sub OnValueHelpButtonClick()
-
-        ' To raise ContextNeeded Event in case the background process bordecast fails just before the user clicks the value help button.
-        Me.RaiseContextNeeded()
-
-        ' Execute the Value Help in case the data has valid entries only. If the data has any errors then skip execution of Value Help.
-        If Not Me.ContainsErrors Then
-            Me.OnInvokeSelector()
-        End If
-
-    End Sub
-
 #End Region
 
 #Region "Initialize UI Texts,Properties and Help"
@@ -443,9 +378,7 @@ Partial Public Class SelUICtrlDDBox
         Me.hlpSelDDControl.SetHelpNavigator(Me, HelpNavigator.Index)
     End Sub
 
-
 #End Region
-
 
 #Region "Internal Methods For DropDown"
 
@@ -514,7 +447,6 @@ Partial Public Class SelUICtrlDDBox
 
 #Region "Internal method to Pop the Value SetValues in case of both Designer and Analyzer scenarios and Dropdown style"
 
-
     ''' <summary>
     ''' Adds all the values if 
     ''' the selected value is a value set otherwise do nothing. 
@@ -563,11 +495,9 @@ Partial Public Class SelUICtrlDDBox
 
 #Region "Internal Methods to Pop All the Values,Variables and Histroy"
 
-
     Private Sub FillAllValues()
         If Not CType(pContext.SelectionObject, ISelAttribute).AllowValues Then Exit Sub
         Dim oldData As ISelGetMetaData
-
 
         If Me.pContext.ValueSource.SupportsValues = SELTSupport.NotSupported Then
             Exit Sub
@@ -638,64 +568,6 @@ Partial Public Class SelUICtrlDDBox
 #Region "Internal Methods to Pop Drop down values"
 
 #Region "Find key in combo and select it"
-
-    Private Function GetSelectedItemKey() As String
-
-        ' An empty string means nothing is selected, and callers then skip restoring the
-        ' selection.
-        Return If(Me.cbxValueHelp.SelectedItem IsNot Nothing, CType(Me.cbxValueHelp.SelectedItem, SelComboBoxEntry).Key, String.Empty)
-
-    End Function
-
-    Private Sub FillDropDownEntries(ByVal iPersonalValues As ISelPersonalValues, Optional ByVal iHierarchy As ISelHierarchy = Nothing)
-        Dim sSelectedKey As String
-        sSelectedKey = Me.GetSelectedItemKey()
-
-        Dim oEntry As SelComboBoxEntry
-        Me.cbxValueHelp.Items.Clear()
-        Dim oValue As ISelFullSelectedValue
-        For Each oPersonalValue As ISelPersonalValue In iPersonalValues
-            oEntry = New SelComboBoxEntry
-            oEntry.Key = oPersonalValue.Key
-
-            ' Value sets keep the personal value as their Value, so choosing one reaches
-            ' AddValueSetToSelection. DisplayKey always holds the key-mode text.
-            If Not oPersonalValue.LowFlag = SELTPersValFlag.ValueSet Then
-                oValue = SELConvert.ToSelectedValue(oPersonalValue, Me.pContext.SelectionObject, iHierarchy, Me.pContext.SelectionObject.IsCompoundCharacteristic, Me.pContext.SelectionObject.UseConcatenatedValue)
-                oEntry.Value = oValue
-                oEntry.Text = SelUIUtil.GetSingleValueDisplayText(oValue, Me.pDisplayMode, Me.pContext.SelectionObject.IsCompoundCharacteristic, Me.pContext.SelectionObject.UseConcatenatedValue, Me.pContext.ExecutionMode, Nothing)
-                oEntry.DisplayKey = SelUIUtil.GetSingleValueDisplayText(oValue, SelUIDisplayMode.Key, Me.pContext.SelectionObject.IsCompoundCharacteristic, Me.pContext.SelectionObject.UseConcatenatedValue, Me.pContext.ExecutionMode, Nothing)
-            Else
-                oEntry.Value = oPersonalValue
-                oEntry.Text = oPersonalValue.DisplayText
-            End If
-            Me.cbxValueHelp.Items.Add(oEntry)
-        Next
-
-        'Before returning, add the preselection
-        Me.FillPreSelectionEntries(Me.pPreSelections)
-
-        ' Select item by key; this is to display the selected variable
-        If sSelectedKey <> String.Empty Then
-            Me.SelectItemByKey(sSelectedKey)
-        End If
-
-    End Sub
-
-    ''' <summary>
-    ''' The first entry with a matching key is selected, and an unknown key changes nothing.
-    ''' </summary>
-    Private Sub SelectItemByKey(ByVal iKey As String)
-
-        Dim oEntry As SelComboBoxEntry
-        For Each oEntry In Me.cbxValueHelp.Items
-            If oEntry.Key = iKey Then
-                Me.cbxValueHelp.SelectedItem = oEntry
-                Exit Sub
-            End If
-        Next
-
-    End Sub
 
     'Build the PRESELECTION as per the rule defined
     Private Sub FillPreSelectionEntries(ByVal iValues As ISelFullSelectedValues, Optional ByVal iSelectThisValue As Boolean = False)
@@ -835,7 +707,6 @@ DDPreSelectionDone:
 
     End Sub
 
-
     Private Sub FillDropDownEntries(ByVal iValues As ISelSelectionValues, Optional ByVal iHierarchy As ISelHierarchy = Nothing)
         Dim i As Integer = 0
 
@@ -844,7 +715,6 @@ DDPreSelectionDone:
         Dim stemp As String
         Dim oSelectedValue As ISelSelectionValue
         Me.cbxValueHelp.Items.Clear()
-
 
         ' At most cMAX_HISTORY_COUNT values are listed; with fewer, all are listed. Unlike the
         ' other overloads, the previous selection is not restored here.
@@ -880,7 +750,6 @@ DDPreSelectionDone:
         Dim oValue As ISelFullSelectedValue
         Dim sSelectedKey As String
 
-
         'Get existing selected variable key
         sSelectedKey = Me.GetSelectedItemKey()
 
@@ -915,13 +784,11 @@ DDPreSelectionDone:
 
 #Region "Internal Methods To Fetch the Values from Context into UI"
 
-
     ''' <summary>
     ''' A Nothing context can occur when the parent failed to build one. Existing values are then
     ''' cleared, and the visible controls are left as they are.
     ''' </summary>
     Private Sub OnContextChanged()
-
 
         If Me.pContext Is Nothing Then
             'In this case there can be many due to excecptions
@@ -1019,7 +886,6 @@ DDPreSelectionDone:
 
     Private Sub CopySelections(ByVal iFromSel As ISelFullSelectedValues, ByRef iToSel As ISelFullSelectedValues)
 
-
         If Not iFromSel Is Nothing AndAlso iFromSel.Count > 0 Then
             If iToSel Is Nothing Then
                 iToSel = New SelSelectedValues("dummy")
@@ -1037,7 +903,6 @@ DDPreSelectionDone:
     End Sub
 
 #End Region
-
 
 #Region "Editing the Selections at runtime"
 
@@ -1093,20 +958,6 @@ DDPreSelectionDone:
 #End Region
 
 #Region "Validation of entries in the ddbox"
-
-    ''' <summary>
-    ''' The flag keeps programmatic text changes from setting the dirty bit in TextChanged. The
-    ''' given values replace the preselection, and the matching entry is selected.
-    ''' </summary>
-    Private Sub SetTextForCombo(ByVal iValues As ISelFullSelectedValues)
-
-        ' When there is a change in the values then previously selected selections become preselections.
-        pIgnoreTextChangedEvent = True
-        Me.CopySelections(iValues, Me.pPreSelections)
-        Me.FillPreSelectionEntries(Me.pPreSelections, True)
-        pIgnoreTextChangedEvent = False
-
-    End Sub
 
     Private Sub ValidateValuesIfNeeded()
 
@@ -1186,7 +1037,6 @@ DDPreSelectionDone:
                             pContext.SelectionObject.DataType = "CHAR")) Then
                             SELErrorHandler.ShowWarning(swarningstring, "", "")
 
-
                             For Each oSelectedValue In oErrorValues
 
                                 pValues.Add(oSelectedValue)
@@ -1257,7 +1107,6 @@ DDPreSelectionDone:
 
         'Variable for the output error text
         Dim sOuputErrTxt As String
-
 
         'Produces an UI Selector instance of type SelSelectorUI.
         oSelectionDialog = New SelUIDialog
@@ -1345,7 +1194,6 @@ DDPreSelectionDone:
             ' selection.
             InvokeSelector = Me.pValues
         End If
-
 
     End Function
 
@@ -1448,7 +1296,6 @@ DDPreSelectionDone:
 
     End Sub
 
-
     ''' <summary>
     ''' An editable control with external input is always DropDown. With no context, or when the
     ''' control is not editable, the display is not Key, or edit is not supported, it is
@@ -1484,60 +1331,6 @@ DDPreSelectionDone:
         End If
         Return True
     End Function
-
-
-    ''' <summary>
-    ''' Reading this property has side effects. It may validate the typed text, replace pValues,
-    ''' show messages and change the error icon. In text-box mode the value is rebuilt from the text
-    ''' on every read.
-    ''' </summary>
-    Public Property Selections() As ISelFullSelectedValues
-        Get
-            If Not Me.pContext Is Nothing AndAlso Not CType(Me.pContext.SelectionObject, ISelAttribute).AllowValueHelp Then
-                Me.FillTextSelections()
-            Else
-                If Me.pValidationRequired Then
-                    SelUIUtil.ValidateTextString = CType(Me.cbxValueHelp, ComboBox).Text
-                End If
-
-                Me.ValidateValuesIfNeeded()
-            End If
-
-            If Not Me.pValues Is Nothing Then
-                Selections = Me.pValues
-            Else
-                ' When pValues is Nothing, callers get a converted empty selection, never Nothing.
-                Selections = SelUIUtil.ConvertSelections(New SelUISelection)
-            End If
-        End Get
-        Set(ByVal Value As ISelFullSelectedValues)
-
-            'Whenever Value of Selections is being set, the PRESELECTION has to be updated with current Selections
-            'Before assignment make PRESELECTION copy
-
-            If Not Value Is Nothing AndAlso Value.Count > 0 Then
-                'Copy CURRENT SELECTION into PRESELECT
-                Me.CopySelections(Value, Me.pPreSelections)
-            End If
-
-            ' pValues then refers to the caller's collection, and RefreshSelections also stores it
-            ' in the context when it is non-empty.
-            Me.pValues = Value
-            Me.RefreshSelections()
-
-        End Set
-    End Property
-
-    Public Property IsEditable() As Boolean
-        Get
-            Return pIsEditable
-        End Get
-        Set(ByVal Value As Boolean)
-
-            pIsEditable = Value
-
-        End Set
-    End Property
 
     Public Property IsHierEditable() As Boolean
         Get
@@ -1612,22 +1405,6 @@ DDPreSelectionDone:
             pValidateUserEntries = Value
         End Set
     End Property
-
-    ' This function is necessary to fix the defect 306582
-    'As part of this fix we are trying to check the error present in the control 
-    '1. If errors are present we are not letting to proceed into the selection
-    '2. If no errors are present and only warnings are present we are popping up
-    '   warning message and allowing selection.
-    ' In this function we will return true if there are no errors in the control
-    ' Otherwise we will retrun the false 
-    Public Function ShowSelector() As Boolean
-        Dim strError As String = Me.errProvider.GetError(Me)
-        If Not strError Is Nothing AndAlso Trim(strError) <> "" Then
-            Return False
-        Else
-            Return True
-        End If
-    End Function
 
     Public Event ContextNeeded(ByVal iSender As Object) Implements ISelSelector.ContextNeeded
 
@@ -1705,7 +1482,7 @@ DDPreSelectionDone:
     ''' ValidateValuesIfNeeded accepts non-existing master data when either this flag or the
     ''' dialog-wide flag is set.
     ''' </summary>
-    Public Property IsNonExisitngMasterDataValuesSupported As Boolean Implements ISelSelector.IsNonExisitngMasterDataValuesSupported
+    Public Property IsNonExisitngMasterDataValuesSupported As Boolean
         Set(value As Boolean)
             var_IsNonExisitngMasterDataValuesSupported = value
         End Set

@@ -2,7 +2,7 @@ Imports com.sap.bi.et.selector.api
 Imports System.Threading
 ''' <summary>A Value Selector Dialog to display a list of values for a attribute</summary>
 ''' <version>2007.09.20</version>
-Public Class SelUIDialog
+Partial Public Class SelUIDialog
     Implements Api.ISelSelector
 
     ''' <summary>
@@ -28,22 +28,6 @@ Public Class SelUIDialog
     ''' Shared, so the setting applies to every SelUIDialog in the process, not per instance.
     ''' </summary>
     Private Shared isNonExistingMasterDataValuesSupported As Boolean
-
-    Private Function GetUserSelection() As Boolean
-        RaiseContextNeeded()
-
-        ' ... selections from selection object ...
-        mDialogForm.InitialDataDisplay(SelUIUtil.ConvertSelections(mContext.Selections, Me.Context.SelectionObject))
-
-        ' Modal call. Only OK counts as a confirmed selection; Cancel or closing the window
-        ' returns False.
-        Dim lDialogResult As DialogResult = mDialogForm.ShowDialog()
-        If lDialogResult = DialogResult.OK Then
-            Return True
-        Else
-            Return False
-        End If
-    End Function
 
     Private Sub RaiseContextNeeded()
         ' OrElse keeps the metadata check off a missing context. The DirectCast requires the
@@ -119,20 +103,6 @@ Public Class SelUIDialog
                                               ByVal iEventArgs As UnhandledExceptionEventArgs)
         ' ExceptionObject is typed as Object, so the CType assumes it is an Exception.
         HandleUnhandledException(CType(iEventArgs.ExceptionObject, Exception))
-    End Sub
-
-
-    Private Sub ChangeContext(ByVal pNewContext As Api.ISelContext)
-        ' Order matters: clear the cache, load metadata, then reapply selections, because the
-        ' display mode is chosen from the loaded multiplicities. The controller is built last,
-        ' over the finished context.
-        mContext = pNewContext
-        Api.SELDataCache.ClearCache()
-        FillContextFromOptions(mContext)
-        ChangeSelections()
-
-        Dim lController As New SelUIDialogController(mContext)
-        mDialogForm.Controller = lController
     End Sub
 
     Private Sub ChangeSelections()
@@ -216,7 +186,6 @@ Public Class SelUIDialog
                 End If
             End If
         End If
-
 
         ' RFC: make sure that for single actual selectios in the dialog form only a single choice
         'box is displayed. hope that this case can be determined at this point...
@@ -326,7 +295,6 @@ Public Class SelUIDialog
             RemoveHandler System.Windows.Forms.Application.ThreadException, AddressOf OnGuiUnhandledException
 
         End Try
-
 
         Return lDialogResult
     End Function

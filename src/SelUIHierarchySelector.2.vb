@@ -6,14 +6,13 @@ Imports com.sap.bi.et.selector.api
 '
 ' <remarks></remarks>
 '------------------------------------------------------------------
-Public Class SelUIHierarchySelector
+Partial Public Class SelUIHierarchySelector
     Implements ISelSelector
 
     Private pIsEditable As Boolean = False
     Private pSelHierDialog As New SelUIFormVariableHierarchy
     Public Event ContextNeeded As api.ISelSelector.ContextNeededEventHandler Implements api.ISelSelector.ContextNeeded
     Public Event SelectionChanged As ISelSelector.SelectionChangedEventHandler Implements ISelSelector.SelectionChanged
-    Private pSelections As ISelFullSelectedValues
     Private pContext As ISelContext
     Private pValidateUserEntries As Boolean
 
@@ -56,21 +55,6 @@ Public Class SelUIHierarchySelector
         End Set
     End Property
 
-    Public Function ShowSelector() As Boolean Implements Api.ISelSelector.ShowSelector
-        Dim ret As Boolean = False
-        ' Both are pushed on every call because Dispose clears them after each show.
-        pSelHierDialog.SelectorContext = pContext
-        pSelHierDialog.Selections = pSelections
-        Dim dr As DialogResult = pSelHierDialog.ShowDialog()
-        If dr = DialogResult.OK Then
-            ret = True
-        End If
-        ' After each show the stored selections and the dialog's context are dropped. Selections
-        ' must be set again before the next call.
-        Dispose()
-        Return ret
-    End Function
-
     Public Property IsEditable() As Boolean Implements Api.ISelSelector.IsEditable
         Get
             Return pIsEditable
@@ -79,14 +63,6 @@ Public Class SelUIHierarchySelector
             pIsEditable = iValue
         End Set
     End Property
-
-    Private Sub ChangeContext(ByVal cContext As ISelContext)
-        ' Metadata is loaded before the context is stored and handed to the dialog.
-        FillContextFromOptions(cContext)
-        pContext = cContext
-
-        pSelHierDialog.SelectorContext = pContext
-    End Sub
 
     Private Sub FillContextFromOptions(ByVal cContext As ISelContext)
         ' A Nothing context skips loading but is still stored and passed on.
