@@ -548,12 +548,12 @@ Friend Class SelUIDialogController
 
     ''' <summary>
     ''' Priority is the user's presentation type, then the context display format, then the
-    ''' attribute's own presentation type. The mode can still end as Unknown.
+    ''' attribute's own presentation type. The mode can still end as Default.
     ''' </summary>
     Private Sub InitDisplayMode()
         mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).UserSetPresentationType)
-        If mDisplayMode = SelUIDisplayMode.Unknown Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.DisplayFormat)
-        If mDisplayMode = SelUIDisplayMode.Unknown Then mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).PresentationType)
+        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.DisplayFormat)
+        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).PresentationType)
     End Sub
 
     Private Sub SetCurrentTool(ByVal pTool As SelUITool)

@@ -642,7 +642,7 @@ Partial Friend Class SelUIDialogForm
 
             For Each Item As SelUISelectionItem In iSelection
                 Select Case Item.SelectionType
-                    Case SelUISelectionType.Singles, SelUISelectionType.FixValueRange
+                    Case SelUISelectionType.FixValue, SelUISelectionType.FixValueRange
                     Case Else
                         lDownloadNotAllowed = SELTexts.DownloadNotAllowed
                 End Select

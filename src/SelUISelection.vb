@@ -23,7 +23,7 @@ Public Class SelUISelection
     ''' <summary>
     ''' This index is 0-based, unlike the 1-based collections in this namespace.
     ''' </summary>
-    ReadOnly Property Item(ByVal pIndex As Integer) As ISelUISelectionItem
+    Default ReadOnly Property Item(ByVal pIndex As Integer) As ISelUISelectionItem
         Get
             Return DirectCast(MyBase.List(pIndex), ISelUISelectionItem)
 

@@ -114,6 +114,27 @@ Friend Class SelUIToolPersonalSelectionController
 
     End Sub
 
+    ''' <summary>
+    ''' The chosen personal values become selection items tagged with full selected values, as the
+    ''' dialog's selection holds them. A chosen value set adds no item of its own (its expanded
+    ''' children are chosen with it) but is remembered in UsedValueSets.
+    ''' </summary>
+    Public Function GetSelectionFromTreeNodes(ByVal pNodes As SelUITreeNodes) As SelUISelection
+        Dim lResult As New SelUISelection
+        Dim lHierarchy As ISelHierarchy = Nothing
+        If mContext.SelectionObject.IsHierarchyActive Then lHierarchy = mContext.SelectionObject.ActiveHierarchy
+        For Each lNode As SelUITreeNode In pNodes
+            Dim lPersValue As ISelPersonalValue = GetPersonalValue(lNode)
+            If IsValueSet(lPersValue) Then
+                RememberUsedValueSet(lPersValue)
+            Else
+                Dim lSelection As ISelFullSelectedValue = SELConvert.ToSelectedValue(lPersValue, mContext.SelectionObject, lHierarchy, mContext.SelectionObject.IsCompoundCharacteristic, mContext.SelectionObject.UseConcatenatedValue)
+                lResult.Add(SelUIUtil.ToSelectionItem(lSelection, mContext.SelectionObject.UseConcatenatedValue, mContext.SelectionObject.IsCompoundCharacteristic))
+            End If
+        Next lNode
+        Return lResult
+    End Function
+
     'implements the abstract method from the super class
     Protected Overrides Sub CreateFromContext()
     End Sub

@@ -860,7 +860,7 @@ Friend Class SelUIToolSingleValuesController
                 CType(mCurSearchAttrContexts(iIndex).SelectionObject, ISelAttribute).MetaDataLoaded = True
                 mCurSearchAttrContexts(iIndex).SelectionObject.AllowVariables = False
                 CType(mCurSearchAttrContexts(iIndex).SelectionObject, ISelAttribute).AllowValueHelp = False
-            ElseIf mCurSearchAttributes(iIndex).AttributeType = AttributeType.CharacteristicValue Then
+            ElseIf mCurSearchAttributes(iIndex).AttributeType = AttributeType.ValueKey Then
                 mCurSearchAttrContexts(iIndex) = SELUIUtil.CopyToValueHelpContext(mContext.SelectionObject, mContext.ValueSource, True)
                 mCurSearchAttrContexts(iIndex).ExecutionMode = mContext.ExecutionMode
                 mCurSearchAttrContexts(iIndex).ValueSource = mContext.ValueSource

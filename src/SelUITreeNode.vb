@@ -120,9 +120,10 @@ Friend Class SelUITreeNodes
     ''' <summary>
     ''' CollectionBase rejects Nothing with ArgumentNullException.
     ''' </summary>
-    Public Sub Add(ByVal pTreeNode As ISelUITreeNode)
+    Public Function Add(ByVal pTreeNode As ISelUITreeNode) As ISelUITreeNode
         List.Add(pTreeNode)
-    End Sub
+        Return pTreeNode
+    End Function
 
     ''' <summary>
     ''' One-based: index 1 reads List(0). Index 0 or Count+1 throws ArgumentOutOfRangeException.
