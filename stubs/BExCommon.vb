@@ -184,7 +184,6 @@ Namespace com.sap.bi.et.common.BExControls
             Public Function PreFilterMessage(ByRef pMessage As Message) As Boolean Implements IMessageFilter.PreFilterMessage
                 If pMessage.Msg <> cWM_KEYDOWN AndAlso pMessage.Msg <> cWM_SYSKEYDOWN Then Return False
                 Dim lKeys As Keys = CType(CInt(pMessage.WParam.ToInt64() And &HFFFF), Keys) Or Control.ModifierKeys
-                If (lKeys And (Keys.Control Or Keys.Alt)) = Keys.None Then Return False
                 Dim lTarget As Control = Control.FromChildHandle(pMessage.HWnd)
                 If lTarget Is Nothing Then Return False
                 Dim lForm As Form = lTarget.FindForm()

@@ -177,6 +177,14 @@ Namespace Syncfusion.Windows.Forms.Tools
         Public Sub New()
             MyBase.New()
             mPopupWindow = New PopupCalendarHost(mCalendar)
+            AddHandler mCalendar.FontChanged, AddressOf mCalendar_FontChanged
+        End Sub
+
+        ''' <summary>
+        ''' The drop-down calendar shows the font set on Calendar.
+        ''' </summary>
+        Private Sub mCalendar_FontChanged(ByVal sender As Object, ByVal e As EventArgs)
+            CalendarFont = mCalendar.Font
         End Sub
 
         ''' <summary>
@@ -277,8 +285,10 @@ Namespace Syncfusion.Windows.Forms.Tools
             End Set
         End Property
 
-        Protected Overrides Sub OnDropDown(ByVal e As EventArgs)
-            MyBase.OnDropDown(e)
+        ''' <summary>
+        ''' Handled as the event, since not every runtime raises it through OnDropDown.
+        ''' </summary>
+        Private Sub Me_DropDown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.DropDown
             RaiseEvent OnPopup(Me, e)
         End Sub
 

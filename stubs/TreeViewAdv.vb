@@ -1653,7 +1653,7 @@ Namespace Syncfusion.Windows.Forms.Tools
                     pGraphics.FillRectangle(SystemBrushes.Highlight, lMark)
                     lTextColor = SystemColors.HighlightText
                 Else
-                    pGraphics.FillRectangle(SystemBrushes.Control, lMark)
+                    pGraphics.FillRectangle(SystemBrushes.ControlDark, lMark)
                     lTextColor = SystemColors.ControlText
                 End If
             End If
