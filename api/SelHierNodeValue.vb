@@ -1,0 +1,127 @@
+Option Strict On
+Option Explicit On
+
+''' <summary>
+''' A node of a hierarchy with its texts. Children holds the nodes below it once they are loaded.
+''' </summary>
+Public Class SelHierNodeValue
+    Implements ISelHierNodeValue, ISelTexts
+
+#Region "Member fields"
+    Private mTechName As String
+    Private mNodeKey As String
+    Private mParentKey As String
+    Private mHasChildren As Boolean
+    Private mChildren As New SelHierNodeValues
+    Private mDisplayText As String
+    Private mShortText As String
+    Private mMediumText As String
+    Private mLongText As String
+#End Region
+
+    ''' <param name="iTechName">The node's name (for a leaf, the value).</param>
+    ''' <param name="iNodeKey">Identifies the node within its hierarchy.</param>
+    ''' <param name="iParentKey">NodeKey of the parent; empty for a root.</param>
+    Public Sub New(ByVal iTechName As String, ByVal iNodeKey As String, ByVal iParentKey As String)
+        mTechName = iTechName
+        mNodeKey = iNodeKey
+        mParentKey = iParentKey
+    End Sub
+
+    Public ReadOnly Property TechName() As String Implements ISelHierNodeValue.TechName
+        Get
+            Return mTechName
+        End Get
+    End Property
+
+    Public ReadOnly Property NodeKey() As String Implements ISelHierNodeValue.NodeKey
+        Get
+            Return mNodeKey
+        End Get
+    End Property
+
+    Public ReadOnly Property ParentKey() As String Implements ISelHierNodeValue.ParentKey
+        Get
+            Return mParentKey
+        End Get
+    End Property
+
+    ''' <summary>True when nodes hang below this one, loaded or not.</summary>
+    Public Property HasChildren() As Boolean Implements ISelHierNodeValue.HasChildren
+        Get
+            Return mHasChildren
+        End Get
+        Set(ByVal iValue As Boolean)
+            mHasChildren = iValue
+        End Set
+    End Property
+
+    Public ReadOnly Property Children() As ISelHierNodeValues Implements ISelHierNodeValue.Children
+        Get
+            Return mChildren
+        End Get
+    End Property
+
+    Public Property DisplayText() As String Implements ISelTexts.DisplayText
+        Get
+            Return mDisplayText
+        End Get
+        Set(ByVal iValue As String)
+            mDisplayText = iValue
+        End Set
+    End Property
+
+    Public Property ShortText() As String Implements ISelTexts.ShortText
+        Get
+            Return mShortText
+        End Get
+        Set(ByVal iValue As String)
+            mShortText = iValue
+        End Set
+    End Property
+
+    Public Property MediumText() As String Implements ISelTexts.MediumText
+        Get
+            Return mMediumText
+        End Get
+        Set(ByVal iValue As String)
+            mMediumText = iValue
+        End Set
+    End Property
+
+    Public Property LongText() As String Implements ISelTexts.LongText
+        Get
+            Return mLongText
+        End Get
+        Set(ByVal iValue As String)
+            mLongText = iValue
+        End Set
+    End Property
+
+End Class
+
+''' <summary>
+''' Nodes of one level, zero-based.
+''' </summary>
+Public Class SelHierNodeValues
+    Implements ISelHierNodeValues
+
+    Private mNodes As New List(Of ISelHierNodeValue)
+
+    Public ReadOnly Property Count() As Integer Implements ISelHierNodeValues.Count
+        Get
+            Return mNodes.Count
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal iIndex As Integer) As ISelHierNodeValue Implements ISelHierNodeValues.Item
+        Get
+            Return mNodes(iIndex)
+        End Get
+    End Property
+
+    Public Sub Add(ByVal iNode As ISelHierNodeValue)
+        mNodes.Add(iNode)
+    End Sub
+
+End Class
