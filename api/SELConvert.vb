@@ -454,7 +454,7 @@ Public Class SELConvert
 
     ''' <summary>
     ''' The parts of iText between hyphens outside braces (a hyphen at the start belongs to the
-    ''' value). Nothing when a brace is not closed or a part is empty.
+    ''' value). Nothing when braces do not pair.
     ''' </summary>
     Private Shared Function SplitBounds(ByVal iText As String, ByVal iSingle As Boolean) As List(Of String)
         Dim lBounds As New List(Of String)
@@ -477,7 +477,7 @@ Public Class SELConvert
             End Select
         Next
         lBounds.Add(iText.Substring(lStart).Trim())
-        If lDepth <> 0 OrElse lBounds.Contains("") Then
+        If lDepth <> 0 Then
             Return Nothing
         End If
         Return lBounds
