@@ -12,17 +12,6 @@ Public Class SelAttribute
 #Region "Member fields"
     Private mTechName As String
     Private mDisplayText As String
-    Private mShortText As String
-    Private mMediumText As String
-    Private mLongText As String
-    Private mVisible As Boolean = True
-    Private mPosition As Integer
-    Private mAllowValues As Boolean = True
-    Private mAllowValueHelp As Boolean = True
-    Private mAllowExcludeOption As Boolean
-    Private mMetaDataLoaded As Boolean
-    Private mPresentationType As SELTPresentation
-    Private mUserSetPresentationType As SELTPresentation
     Private mAllowedOperators As New Dictionary(Of SELTPresFormat, SelAllowedOperators)
 #End Region
 
@@ -50,108 +39,24 @@ Public Class SelAttribute
         End Set
     End Property
 
-    Public Property ShortText() As String Implements ISelTexts.ShortText
-        Get
-            Return mShortText
-        End Get
-        Set(ByVal iValue As String)
-            mShortText = iValue
-        End Set
-    End Property
-
-    Public Property MediumText() As String Implements ISelTexts.MediumText
-        Get
-            Return mMediumText
-        End Get
-        Set(ByVal iValue As String)
-            mMediumText = iValue
-        End Set
-    End Property
-
-    Public Property LongText() As String Implements ISelTexts.LongText
-        Get
-            Return mLongText
-        End Get
-        Set(ByVal iValue As String)
-            mLongText = iValue
-        End Set
-    End Property
+    Public Property ShortText As String Implements ISelTexts.ShortText
+    Public Property MediumText As String Implements ISelTexts.MediumText
+    Public Property LongText As String Implements ISelTexts.LongText
 #End Region
 
 #Region "Display and permissions"
-    Public Property Visible() As Boolean Implements ISelAttribute.Visible
-        Get
-            Return mVisible
-        End Get
-        Set(ByVal iValue As Boolean)
-            mVisible = iValue
-        End Set
-    End Property
-
-    Public Property Position() As Integer Implements ISelAttribute.Position
-        Get
-            Return mPosition
-        End Get
-        Set(ByVal iValue As Integer)
-            mPosition = iValue
-        End Set
-    End Property
-
-    Public Property AllowValues() As Boolean Implements ISelAttribute.AllowValues
-        Get
-            Return mAllowValues
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowValues = iValue
-        End Set
-    End Property
-
-    Public Property AllowValueHelp() As Boolean Implements ISelAttribute.AllowValueHelp
-        Get
-            Return mAllowValueHelp
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowValueHelp = iValue
-        End Set
-    End Property
-
-    Public Property AllowExcludeOption() As Boolean Implements ISelAttribute.AllowExcludeOption
-        Get
-            Return mAllowExcludeOption
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowExcludeOption = iValue
-        End Set
-    End Property
+    Public Property Visible As Boolean = True Implements ISelAttribute.Visible
+    Public Property Position As Integer Implements ISelAttribute.Position
+    Public Property AllowValues As Boolean = True Implements ISelAttribute.AllowValues
+    Public Property AllowValueHelp As Boolean = True Implements ISelAttribute.AllowValueHelp
+    Public Property AllowExcludeOption As Boolean Implements ISelAttribute.AllowExcludeOption
 
     ''' <summary>True once the description has been loaded from a value source.</summary>
-    Public Property MetaDataLoaded() As Boolean Implements ISelAttribute.MetaDataLoaded
-        Get
-            Return mMetaDataLoaded
-        End Get
-        Set(ByVal iValue As Boolean)
-            mMetaDataLoaded = iValue
-        End Set
-    End Property
-
-    Public Property PresentationType() As SELTPresentation Implements ISelAttribute.PresentationType
-        Get
-            Return mPresentationType
-        End Get
-        Set(ByVal iValue As SELTPresentation)
-            mPresentationType = iValue
-        End Set
-    End Property
+    Public Property MetaDataLoaded As Boolean Implements ISelAttribute.MetaDataLoaded
+    Public Property PresentationType As SELTPresentation Implements ISelAttribute.PresentationType
 
     ''' <summary>The user's choice; Default means the attribute's own PresentationType.</summary>
-    Public Property UserSetPresentationType() As SELTPresentation Implements ISelAttribute.UserSetPresentationType
-        Get
-            Return mUserSetPresentationType
-        End Get
-        Set(ByVal iValue As SELTPresentation)
-            mUserSetPresentationType = iValue
-        End Set
-    End Property
+    Public Property UserSetPresentationType As SELTPresentation Implements ISelAttribute.UserSetPresentationType
 #End Region
 
 #Region "Operators"

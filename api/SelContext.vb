@@ -12,13 +12,6 @@ Public Class SelContext
 #Region "Member fields"
     Private mSelectionObject As ISelInfoObject
     Private mValueSource As ISelGetMetaData
-    Private mExecutionMode As SELTExecutionMode
-    Private mSelectorType As SELTSelectorType
-    Private mDisplayFormat As SELTPresentation
-    Private mSelections As ISelFullSelectedValues = New SelSelectedValues("")
-    Private mAllowContainsPattern As Boolean
-    Private mAllowExternalInput As Boolean
-    Private mAllowExpandCollapse As Boolean = True
 #End Region
 
     Public Sub New(ByVal iSelectionObject As ISelInfoObject, ByVal iValueSource As ISelGetMetaData)
@@ -41,69 +34,16 @@ Public Class SelContext
         End Set
     End Property
 
-    Public Property ExecutionMode() As SELTExecutionMode Implements ISelContext.ExecutionMode
-        Get
-            Return mExecutionMode
-        End Get
-        Set(ByVal iValue As SELTExecutionMode)
-            mExecutionMode = iValue
-        End Set
-    End Property
-
-    Public Property SelectorType() As SELTSelectorType Implements ISelContext.SelectorType
-        Get
-            Return mSelectorType
-        End Get
-        Set(ByVal iValue As SELTSelectorType)
-            mSelectorType = iValue
-        End Set
-    End Property
+    Public Property ExecutionMode As SELTExecutionMode Implements ISelContext.ExecutionMode
+    Public Property SelectorType As SELTSelectorType Implements ISelContext.SelectorType
 
     ''' <summary>How values are shown; Default leaves it to the characteristic.</summary>
-    Public Property DisplayFormat() As SELTPresentation Implements ISelContext.DisplayFormat
-        Get
-            Return mDisplayFormat
-        End Get
-        Set(ByVal iValue As SELTPresentation)
-            mDisplayFormat = iValue
-        End Set
-    End Property
-
-    Public Property Selections() As ISelFullSelectedValues Implements ISelContext.Selections
-        Get
-            Return mSelections
-        End Get
-        Set(ByVal iValue As ISelFullSelectedValues)
-            mSelections = iValue
-        End Set
-    End Property
-
-    Public Property AllowContainsPattern() As Boolean Implements ISelContext.AllowContainsPattern
-        Get
-            Return mAllowContainsPattern
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowContainsPattern = iValue
-        End Set
-    End Property
+    Public Property DisplayFormat As SELTPresentation Implements ISelContext.DisplayFormat
+    Public Property Selections As ISelFullSelectedValues = New SelSelectedValues("") Implements ISelContext.Selections
+    Public Property AllowContainsPattern As Boolean Implements ISelContext.AllowContainsPattern
 
     ''' <summary>True when the user may type values that are not in the value help.</summary>
-    Public Property AllowExternalInput() As Boolean Implements ISelContext.AllowExternalInput
-        Get
-            Return mAllowExternalInput
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowExternalInput = iValue
-        End Set
-    End Property
-
-    Public Property AllowExpandCollapse() As Boolean Implements ISelContext.AllowExpandCollapse
-        Get
-            Return mAllowExpandCollapse
-        End Get
-        Set(ByVal iValue As Boolean)
-            mAllowExpandCollapse = iValue
-        End Set
-    End Property
+    Public Property AllowExternalInput As Boolean Implements ISelContext.AllowExternalInput
+    Public Property AllowExpandCollapse As Boolean = True Implements ISelContext.AllowExpandCollapse
 
 End Class

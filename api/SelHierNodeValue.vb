@@ -11,12 +11,7 @@ Public Class SelHierNodeValue
     Private mTechName As String
     Private mNodeKey As String
     Private mParentKey As String
-    Private mHasChildren As Boolean
     Private mChildren As New SelHierNodeValues
-    Private mDisplayText As String
-    Private mShortText As String
-    Private mMediumText As String
-    Private mLongText As String
 #End Region
 
     ''' <param name="iTechName">The node's name (for a leaf, the value).</param>
@@ -47,14 +42,7 @@ Public Class SelHierNodeValue
     End Property
 
     ''' <summary>True when nodes hang below this one, loaded or not.</summary>
-    Public Property HasChildren() As Boolean Implements ISelHierNodeValue.HasChildren
-        Get
-            Return mHasChildren
-        End Get
-        Set(ByVal iValue As Boolean)
-            mHasChildren = iValue
-        End Set
-    End Property
+    Public Property HasChildren As Boolean Implements ISelHierNodeValue.HasChildren
 
     Public ReadOnly Property Children() As ISelHierNodeValues Implements ISelHierNodeValue.Children
         Get
@@ -62,41 +50,10 @@ Public Class SelHierNodeValue
         End Get
     End Property
 
-    Public Property DisplayText() As String Implements ISelTexts.DisplayText
-        Get
-            Return mDisplayText
-        End Get
-        Set(ByVal iValue As String)
-            mDisplayText = iValue
-        End Set
-    End Property
-
-    Public Property ShortText() As String Implements ISelTexts.ShortText
-        Get
-            Return mShortText
-        End Get
-        Set(ByVal iValue As String)
-            mShortText = iValue
-        End Set
-    End Property
-
-    Public Property MediumText() As String Implements ISelTexts.MediumText
-        Get
-            Return mMediumText
-        End Get
-        Set(ByVal iValue As String)
-            mMediumText = iValue
-        End Set
-    End Property
-
-    Public Property LongText() As String Implements ISelTexts.LongText
-        Get
-            Return mLongText
-        End Get
-        Set(ByVal iValue As String)
-            mLongText = iValue
-        End Set
-    End Property
+    Public Property DisplayText As String Implements ISelTexts.DisplayText
+    Public Property ShortText As String Implements ISelTexts.ShortText
+    Public Property MediumText As String Implements ISelTexts.MediumText
+    Public Property LongText As String Implements ISelTexts.LongText
 
 End Class
 

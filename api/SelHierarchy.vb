@@ -10,13 +10,6 @@ Public Class SelHierarchy
 #Region "Member fields"
     Private mTechName As String
     Private mVersion As String
-    Private mDisplayText As String
-    Private mDateTo As String
-    Private mDateToExt As String
-    Private mTempHierValue As String
-    Private mUseKeyDate As Boolean
-    Private mHierSID As String
-    Private mTextDate As String
 #End Region
 
     Public Sub New(ByVal iTechName As String, ByVal iVersion As String)
@@ -36,69 +29,15 @@ Public Class SelHierarchy
         End Get
     End Property
 
-    Public Property DisplayText() As String Implements ISelHierarchy.DisplayText
-        Get
-            Return mDisplayText
-        End Get
-        Set(ByVal iValue As String)
-            mDisplayText = iValue
-        End Set
-    End Property
+    Public Property DisplayText As String Implements ISelHierarchy.DisplayText
 
     ''' <summary>The date the hierarchy is valid to, internal (yyyyMMdd).</summary>
-    Public Property DateTo() As String Implements ISelHierarchy.DateTo
-        Get
-            Return mDateTo
-        End Get
-        Set(ByVal iValue As String)
-            mDateTo = iValue
-        End Set
-    End Property
-
-    Public Property DateToExt() As String Implements ISelHierarchy.DateToExt
-        Get
-            Return mDateToExt
-        End Get
-        Set(ByVal iValue As String)
-            mDateToExt = iValue
-        End Set
-    End Property
-
-    Public Property TempHierValue() As String Implements ISelHierarchy.TempHierValue
-        Get
-            Return mTempHierValue
-        End Get
-        Set(ByVal iValue As String)
-            mTempHierValue = iValue
-        End Set
-    End Property
-
-    Public Property UseKeyDate() As Boolean Implements ISelHierarchy.UseKeyDate
-        Get
-            Return mUseKeyDate
-        End Get
-        Set(ByVal iValue As Boolean)
-            mUseKeyDate = iValue
-        End Set
-    End Property
-
-    Public Property HierSID() As String Implements ISelHierarchy.HierSID
-        Get
-            Return mHierSID
-        End Get
-        Set(ByVal iValue As String)
-            mHierSID = iValue
-        End Set
-    End Property
-
-    Public Property TextDate() As String Implements ISelHierarchy.TextDate
-        Get
-            Return mTextDate
-        End Get
-        Set(ByVal iValue As String)
-            mTextDate = iValue
-        End Set
-    End Property
+    Public Property DateTo As String Implements ISelHierarchy.DateTo
+    Public Property DateToExt As String Implements ISelHierarchy.DateToExt
+    Public Property TempHierValue As String Implements ISelHierarchy.TempHierValue
+    Public Property UseKeyDate As Boolean Implements ISelHierarchy.UseKeyDate
+    Public Property HierSID As String Implements ISelHierarchy.HierSID
+    Public Property TextDate As String Implements ISelHierarchy.TextDate
 
 End Class
 

@@ -7,36 +7,9 @@ Option Explicit On
 ''' </summary>
 Public Class SelPersFilterCondition
 
-    Private mValueFlag As SELTPersValFlag
-    Private mParameterSelection As SELTParameterSelection
-    Private mSign As SELTSignType
-
-    Public Property ValueFlag() As SELTPersValFlag
-        Get
-            Return mValueFlag
-        End Get
-        Set(ByVal iValue As SELTPersValFlag)
-            mValueFlag = iValue
-        End Set
-    End Property
-
-    Public Property ParameterSelection() As SELTParameterSelection
-        Get
-            Return mParameterSelection
-        End Get
-        Set(ByVal iValue As SELTParameterSelection)
-            mParameterSelection = iValue
-        End Set
-    End Property
-
-    Public Property Sign() As SELTSignType
-        Get
-            Return mSign
-        End Get
-        Set(ByVal iValue As SELTSignType)
-            mSign = iValue
-        End Set
-    End Property
+    Public Property ValueFlag As SELTPersValFlag
+    Public Property ParameterSelection As SELTParameterSelection
+    Public Property Sign As SELTSignType
 
 End Class
 

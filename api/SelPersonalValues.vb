@@ -8,7 +8,6 @@ Public Class SelPersonalValues
     Implements ISelPersonalValues
 
     Private mValues As New List(Of ISelPersonalValue)
-    Private mValidValues As Boolean = True
 
     ''' <param name="iName">Name of the collection; callers pass a placeholder and nothing reads it.</param>
     Public Sub New(ByVal iName As String)
@@ -67,14 +66,7 @@ Public Class SelPersonalValues
     End Sub
 
     ''' <summary>True while the entries are current; set False to have them loaded again.</summary>
-    Public Property ValidValues() As Boolean Implements ISelPersonalValues.ValidValues
-        Get
-            Return mValidValues
-        End Get
-        Set(ByVal iValue As Boolean)
-            mValidValues = iValue
-        End Set
-    End Property
+    Public Property ValidValues As Boolean = True Implements ISelPersonalValues.ValidValues
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return mValues.GetEnumerator()

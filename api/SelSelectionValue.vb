@@ -11,11 +11,6 @@ Public Class SelSelectionValue
     Private mTechName As String
     Private mInternalValue As String
     Private mExternalValueNC As String
-    Private mIsLeafNode As Boolean = True
-    Private mDisplayText As String
-    Private mShortText As String
-    Private mMediumText As String
-    Private mLongText As String
     Private mAttributeKeys As New Dictionary(Of String, String)
     Private mAttributeTexts As New Dictionary(Of String, String)
 #End Region
@@ -53,14 +48,7 @@ Public Class SelSelectionValue
     End Property
 
     ''' <summary>In a hierarchy, False for a value that has nodes below it.</summary>
-    Public Property IsLeafNode() As Boolean Implements ISelSelectionValue.IsLeafNode
-        Get
-            Return mIsLeafNode
-        End Get
-        Set(ByVal iValue As Boolean)
-            mIsLeafNode = iValue
-        End Set
-    End Property
+    Public Property IsLeafNode As Boolean = True Implements ISelSelectionValue.IsLeafNode
 
     ''' <summary>The key of the value's attribute; Nothing when the attribute is not set.</summary>
     Public ReadOnly Property AttributeKey(ByVal iAttributeTechName As String) As String Implements ISelSelectionValue.AttributeKey
@@ -85,41 +73,10 @@ Public Class SelSelectionValue
         mAttributeTexts(iAttributeTechName) = iText
     End Sub
 
-    Public Property DisplayText() As String Implements ISelTexts.DisplayText
-        Get
-            Return mDisplayText
-        End Get
-        Set(ByVal iValue As String)
-            mDisplayText = iValue
-        End Set
-    End Property
-
-    Public Property ShortText() As String Implements ISelTexts.ShortText
-        Get
-            Return mShortText
-        End Get
-        Set(ByVal iValue As String)
-            mShortText = iValue
-        End Set
-    End Property
-
-    Public Property MediumText() As String Implements ISelTexts.MediumText
-        Get
-            Return mMediumText
-        End Get
-        Set(ByVal iValue As String)
-            mMediumText = iValue
-        End Set
-    End Property
-
-    Public Property LongText() As String Implements ISelTexts.LongText
-        Get
-            Return mLongText
-        End Get
-        Set(ByVal iValue As String)
-            mLongText = iValue
-        End Set
-    End Property
+    Public Property DisplayText As String Implements ISelTexts.DisplayText
+    Public Property ShortText As String Implements ISelTexts.ShortText
+    Public Property MediumText As String Implements ISelTexts.MediumText
+    Public Property LongText As String Implements ISelTexts.LongText
 
 End Class
 

@@ -10,13 +10,6 @@ Public Class SelVariable
 #Region "Member fields"
     Private mUid As String
     Private mTechName As String
-    Private mDisplayText As String
-    Private mLongText As String
-    Private mVariableType As SELTVariableType
-    Private mParameterSelection As SELTParameterSelection
-    Private mIsDate As Boolean
-    Private mIsVersion As Boolean
-    Private mIsContextFree As Boolean
 #End Region
 
     Public Sub New(ByVal iUid As String, ByVal iTechName As String)
@@ -36,68 +29,13 @@ Public Class SelVariable
         End Get
     End Property
 
-    Public Property DisplayText() As String Implements ISelVariable.DisplayText
-        Get
-            Return mDisplayText
-        End Get
-        Set(ByVal iValue As String)
-            mDisplayText = iValue
-        End Set
-    End Property
-
-    Public Property LongText() As String Implements ISelVariable.LongText
-        Get
-            Return mLongText
-        End Get
-        Set(ByVal iValue As String)
-            mLongText = iValue
-        End Set
-    End Property
-
-    Public Property VariableType() As SELTVariableType Implements ISelVariable.VariableType
-        Get
-            Return mVariableType
-        End Get
-        Set(ByVal iValue As SELTVariableType)
-            mVariableType = iValue
-        End Set
-    End Property
-
-    Public Property ParameterSelection() As SELTParameterSelection Implements ISelVariable.ParameterSelection
-        Get
-            Return mParameterSelection
-        End Get
-        Set(ByVal iValue As SELTParameterSelection)
-            mParameterSelection = iValue
-        End Set
-    End Property
-
-    Public Property IsDate() As Boolean Implements ISelVariable.IsDate
-        Get
-            Return mIsDate
-        End Get
-        Set(ByVal iValue As Boolean)
-            mIsDate = iValue
-        End Set
-    End Property
-
-    Public Property IsVersion() As Boolean Implements ISelVariable.IsVersion
-        Get
-            Return mIsVersion
-        End Get
-        Set(ByVal iValue As Boolean)
-            mIsVersion = iValue
-        End Set
-    End Property
-
-    Public Property IsContextFree() As Boolean Implements ISelVariable.IsContextFree
-        Get
-            Return mIsContextFree
-        End Get
-        Set(ByVal iValue As Boolean)
-            mIsContextFree = iValue
-        End Set
-    End Property
+    Public Property DisplayText As String Implements ISelVariable.DisplayText
+    Public Property LongText As String Implements ISelVariable.LongText
+    Public Property VariableType As SELTVariableType Implements ISelVariable.VariableType
+    Public Property ParameterSelection As SELTParameterSelection Implements ISelVariable.ParameterSelection
+    Public Property IsDate As Boolean Implements ISelVariable.IsDate
+    Public Property IsVersion As Boolean Implements ISelVariable.IsVersion
+    Public Property IsContextFree As Boolean Implements ISelVariable.IsContextFree
 
 End Class
 
