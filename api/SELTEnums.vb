@@ -160,8 +160,10 @@ Public Enum SELTParameterSelection
 End Enum
 
 ''' <summary>
-''' What a personal value (history or favourite entry) holds. Selection and ValueSet both name a
-''' saved value set.
+''' What a personal value (history or favourite entry) holds. Compound, Selection and ValueSet all
+''' name a saved value set, the compound of several selections: SelUIUtil.ToSelectionItem shows
+''' Compound as the selection type for multiple selection, and GetFilterConditions asks for it
+''' where more than one value may be chosen, as favourites need.
 ''' </summary>
 Public Enum SELTPersValFlag
     Value = 0
@@ -169,8 +171,8 @@ Public Enum SELTPersValFlag
     Variable = 2
     Hierarchy = 3
     Compound = 4
-    Selection = 5
-    ValueSet = 5
+    Selection = 4
+    ValueSet = 4
 End Enum
 
 ''' <summary>

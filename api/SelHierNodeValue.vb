@@ -81,4 +81,8 @@ Public Class SelHierNodeValues
         mNodes.Add(iNode)
     End Sub
 
+    Public Sub Clear()
+        mNodes.Clear()
+    End Sub
+
 End Class

@@ -3,15 +3,16 @@ Option Explicit On
 
 ''' <summary>
 ''' One filter for reading personal values: which kind of entry, which parameter selection and
-''' which sign. A class, so one instance may fill several slots of a filter array.
+''' which sign. A value type: SelUIUtil.GetFilterConditions fills the slots of a filter array from
+''' one variable that it changes between the slots, so each slot keeps its own copy.
 ''' </summary>
-Public Class SelPersFilterCondition
+Public Structure SelPersFilterCondition
 
     Public Property ValueFlag As SELTPersValFlag
     Public Property ParameterSelection As SELTParameterSelection
     Public Property Sign As SELTSignType
 
-End Class
+End Structure
 
 ''' <summary>
 ''' A filter array (SelPersFilterCondition()) under another name. It converts to and from the

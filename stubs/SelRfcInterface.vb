@@ -99,6 +99,17 @@ Namespace com.sap.bi.et.selector.api
         End Function
 
         ''' <summary>
+        ''' Every info object the server serves, in the order of its tables.
+        ''' </summary>
+        Public Function ReadInfoObjects() As List(Of SelRfcInfoObject)
+            Dim lInfoObjects As New List(Of SelRfcInfoObject)
+            For Each lElement As XElement In Data.<infoObject>
+                lInfoObjects.Add(ReadInfoObject(lElement.@name))
+            Next
+            Return lInfoObjects
+        End Function
+
+        ''' <summary>
         ''' The info object's master data in the server's order (by key), with texts and attribute
         ''' values; with iOnlyAuthorized only the values the user is authorized for.
         ''' </summary>
@@ -145,8 +156,8 @@ Namespace com.sap.bi.et.selector.api
 
         ''' <summary>
         ''' All nodes of one hierarchy, each parent before its children and children in their
-        ''' order. Root nodes have ParentId "". Without iDateTo the first hierarchy of that name and
-        ''' version is read.
+        ''' order. Root nodes have ParentId "". With iDateTo (yyyyMMdd) the hierarchy of that name and
+        ''' version valid on that date is read, without it the first one.
         ''' </summary>
         Public Function ReadHierarchyNodes(ByVal iInfoObject As String, ByVal iHierarchy As String, _
                                            ByVal iVersion As String, ByVal iDateTo As String) As List(Of SelRfcHierNode)
@@ -154,7 +165,8 @@ Namespace com.sap.bi.et.selector.api
             For Each lElement As XElement In Data.<hierarchy>
                 If lElement.@infoObject = iInfoObject AndAlso lElement.@name = iHierarchy _
                    AndAlso Field(lElement, "version") = If(iVersion, "") _
-                   AndAlso (String.IsNullOrEmpty(iDateTo) OrElse Field(lElement, "dateTo") = iDateTo) Then
+                   AndAlso (String.IsNullOrEmpty(iDateTo) OrElse (String.CompareOrdinal(Field(lElement, "dateFrom"), iDateTo) <= 0 _
+                                                                AndAlso String.CompareOrdinal(iDateTo, Field(lElement, "dateTo")) <= 0)) Then
                     Dim lTexts As New Dictionary(Of String, SelRfcValue)
                     For Each lValue As SelRfcValue In ReadMasterData(iInfoObject, False)
                         lTexts(lValue.Key) = lValue
