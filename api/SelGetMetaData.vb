@@ -160,8 +160,9 @@ Public Class SelGetMetaData
 #Region "Info object, hierarchies and settings"
     ''' <summary>
     ''' Fills iInfoObject (a SelInfoObject) with what the backend says of the characteristic:
-    ''' what may be selected, the kind and texts of its values and its attributes with the
-    ''' operators they allow. OKNotAllLoaded when the backend does not know it.
+    ''' the kind and texts of its values, what the backend offers for it and its attributes with
+    ''' the operators they allow. The options that the context's creator sets (multiplicities and
+    ''' the writable Allow* flags) stay as they are. OKNotAllLoaded when the backend does not know it.
     ''' </summary>
     Public Overridable Function LoadInfoObject(ByVal iTechName As String, ByVal iInfoObject As ISelInfoObject) As SELTProcessResult Implements ISelDataProvider.LoadInfoObject
         Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iTechName)
@@ -173,21 +174,9 @@ Public Class SelGetMetaData
         With lInfoObject
             .DisplayText = lRow.Text
             .DataType = lRow.DataType
-            .ValueMultiplicity = CType(lRow.ValueMultiplicity, SELTMultiplicity)
-            .RangeMultiplicity = CType(lRow.RangeMultiplicity, SELTMultiplicity)
-            .HierMultiplicity = CType(lRow.HierMultiplicity, SELTMultiplicity)
-            .AllowValues = lRow.Allows("Values")
-            .AllowValueHelp = lRow.Allows("ValueHelp")
             .AllowDirectInput = lRow.Allows("DirectInput")
-            .AllowExcludeOption = lRow.Allows("ExcludeOption")
             .AllowLowerCase = lRow.Allows("LowerCase")
-            .AllowVariables = lRow.Allows("Variables")
             .AllowVariableOffset = lRow.Allows("VariableOffset")
-            .AllowVariableMaintenance = lRow.Allows("VariableMaintenance")
-            .AllowHistory = lRow.Allows("History")
-            .AllowFavourites = lRow.Allows("Favourites")
-            .AllowSettings = lRow.Allows("Settings")
-            .AllowRestrictions = lRow.Allows("Restrictions")
             .AllowHierarchies = lRow.Allows("Hierarchies")
             .AllowHierarchyVariables = lRow.Allows("HierarchyVariables")
             .AllowOnlyHierarchies = lRow.Allows("OnlyHierarchies")
@@ -198,7 +187,7 @@ Public Class SelGetMetaData
             .PresentationType = ToPresentation(lRow.Presentation)
             .TextType = ToTextType(lRow.TextType)
             .AllowedReadModes = ToReadModes(lRow.ReadModes)
-            If .AllowedReadModes.Length > 0 Then
+            If .AllowedReadModes.Length > 0 AndAlso Not SELConvert.IsReadModeAllowed(.AllowedReadModes, .ReadMode) Then
                 .ReadMode = .AllowedReadModes(0)
             End If
             .MaxRows = lRow.MaxRows

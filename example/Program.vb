@@ -19,6 +19,8 @@ Module Program
         Dim lContext As ISelContext = SELContextFactory.GetDefaultContext(SELTCaller.BExDialog, iArgs(1))
         With lContext.SelectionObject
             .AllowValueHelp = True
+            .AllowExcludeOption = True
+            .AllowRestrictions = True
             .AllowFavourites = True
             .AllowHistory = True
             .AllowVariables = True
