@@ -1648,6 +1648,10 @@ Partial Friend Class SelUIDialogForm
         pCtrlTool.Visible = False
         Me.pnlAreaMiddleLeft.Controls.Add(pCtrlTool)
         pCtrlTool.Dock = DockStyle.Fill
+        ' The tool loads on a worker thread before it is shown; its handle must exist by then so
+        ' that InvokeRequired sends the loaded data back to this thread (Mono does not look at
+        ' the parent's handle for a control without one).
+        Dim lHandle As IntPtr = pCtrlTool.Handle
     End Sub
 
     Private Sub ShowCurrentTool()
