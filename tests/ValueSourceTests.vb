@@ -21,6 +21,11 @@ Public Class ValueSourceTests
     Private Shared Function DialogContext() As ISelContext
         Dim lContext As ISelContext = SELContextFactory.GetDefaultContext(SELTCaller.BExDialog, "0COUNTRY")
         Dim lDialog As New SelUIDialog
+        lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Multiple
+        lContext.SelectionObject.RangeMultiplicity = SELTMultiplicity.Multiple
+        lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.Multiple
+        lContext.SelectionObject.AllowFavourites = True
+        lContext.SelectionObject.AllowHistory = True
         lDialog.SelectorContext = lContext
         Return lContext
     End Function
