@@ -304,11 +304,14 @@ Public Enum SELTTextType
 End Enum
 
 ''' <summary>
-''' What a variable stands for. Characteristic values, flat hierarchies and single are the
-''' variables of plain values; Automatic, Input and Processing name how a variable is filled.
+''' What a variable stands for. FlatHierarchies (also Single) is the type of the variables of
+''' plain values: the variables tool lists and creates them under it, the variable-hierarchy
+''' dialog asks its version and date boxes for them. As an info object's VariableType,
+''' CharacteristicValues asks the variables tool for both those and, where hierarchies are
+''' allowed, hierarchy node variables (SelUIToolVariablesController.CreateVariableTypes), so it
+''' has a value of its own. Automatic, Input and Processing name how a variable is filled.
 ''' </summary>
 Public Enum SELTVariableType
-    SELTVariableTypeCharacteristicValues = 0
     SELTVariableTypeFlatHierarchies = 0
     SELTVariableTypeSingle = 0
     SELTVariableTypeHierarchyNode = 1
@@ -319,4 +322,5 @@ Public Enum SELTVariableType
     Automatic = 5
     Input = 6
     Processing = 7
+    SELTVariableTypeCharacteristicValues = 8
 End Enum

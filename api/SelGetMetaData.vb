@@ -1207,7 +1207,7 @@ Public Class SelGetMetaData
             Case "Formula"
                 lVariable.VariableType = SELTVariableType.SELTVariableTypeFormulas
             Case Else
-                lVariable.VariableType = SELTVariableType.SELTVariableTypeCharacteristicValues
+                lVariable.VariableType = SELTVariableType.SELTVariableTypeFlatHierarchies
         End Select
         Select Case iRow.Selection
             Case "Multiple"
