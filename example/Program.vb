@@ -25,6 +25,8 @@ Module Program
             .AllowHistory = True
             .AllowVariables = True
             .AllowVariableMaintenance = True
+            .VariableEditor = New SelVariableEditor(Function(iText As String) InputBox("Description of the variable", "Variable", iText))
+            .VariableType = SELTVariableType.SELTVariableTypeCharacteristicValues
             .AllowSettings = True
             .ValueMultiplicity = SELTMultiplicity.Multiple
             .RangeMultiplicity = SELTMultiplicity.Multiple

@@ -10,7 +10,9 @@ Imports System.Xml.Linq
 ' program, which can't be had here. It serves the server's tables (info objects, master data,
 ' hierarchies, variables) from SelRfcData.xml, invented sample data embedded in this assembly, and
 ' keeps each user's history, favourites and settings in the file <PersonalDataFolder>\<User>.xml.
-' It only hands out and stores rows: searching, filtering and validating are SelGetMetaData's work.
+' Variables that the host's variable editor creates, changes or deletes are kept in memory for the
+' session. It only hands out and stores rows: searching, filtering and validating are
+' SelGetMetaData's work.
 '****************************************************************************************************
 
 Namespace com.sap.bi.et.selector.api
@@ -205,6 +207,42 @@ Namespace com.sap.bi.et.selector.api
             Next
             Return lVariables
         End Function
+
+        ''' <summary>
+        ''' Adds iVariable (with its values) to the server's variables, or replaces the variable
+        ''' of its name, for the rest of the session: the data file itself is not written.
+        ''' </summary>
+        Public Sub WriteVariable(ByVal iVariable As SelRfcVariable)
+            Dim lElement As New XElement("variable", New XAttribute("name", iVariable.TechName), _
+                New XAttribute("text", If(iVariable.Text, "")), New XAttribute("infoObject", iVariable.InfoObject), _
+                New XAttribute("type", iVariable.Type), New XAttribute("selection", iVariable.Selection), _
+                New XAttribute("hierarchy", If(iVariable.Hierarchy, "")), New XAttribute("contextFree", If(iVariable.ContextFree, "true", "false")))
+            For Each lValue As SelRfcVariableValue In iVariable.Values
+                lElement.Add(New XElement("value", New XAttribute("sign", lValue.Sign), New XAttribute("option", lValue.Operator), _
+                    New XAttribute("low", If(lValue.Low, "")), New XAttribute("high", If(lValue.High, ""))))
+            Next
+            SyncLock mLock
+                Dim lOld As XElement = FindElement("variable", iVariable.TechName)
+                If lOld Is Nothing Then
+                    Data.Add(lElement)
+                Else
+                    lOld.ReplaceWith(lElement)
+                End If
+            End SyncLock
+        End Sub
+
+        ''' <summary>
+        ''' Removes the variable iTechName from the server's variables for the rest of the
+        ''' session; False when there is none of that name.
+        ''' </summary>
+        Public Function DeleteVariable(ByVal iTechName As String) As Boolean
+            SyncLock mLock
+                Dim lElement As XElement = FindElement("variable", iTechName)
+                If lElement Is Nothing Then Return False
+                lElement.Remove()
+                Return True
+            End SyncLock
+        End Function
 #End Region
 
 #Region "Personal data"
@@ -286,7 +324,14 @@ Namespace com.sap.bi.et.selector.api
         End Property
 
         Private Shared Function FindInfoObject(ByVal iTechName As String) As XElement
-            For Each lElement As XElement In Data.<infoObject>
+            Return FindElement("infoObject", iTechName)
+        End Function
+
+        ''' <summary>
+        ''' The server's iElementName element named iTechName, or Nothing.
+        ''' </summary>
+        Private Shared Function FindElement(ByVal iElementName As String, ByVal iTechName As String) As XElement
+            For Each lElement As XElement In Data.Elements(iElementName)
                 If lElement.@name = iTechName Then Return lElement
             Next
             Return Nothing
