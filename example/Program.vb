@@ -15,6 +15,8 @@ Module Program
             Return 1
         End If
         Application.EnableVisualStyles()
+        ' The host is connected: the date mask formats dates, the custom property starts the dialog on single values.
+        com.sap.bi.et.Communication.CommunicationFactory.SAPConnection = New com.sap.bi.et.Communication.ServerConnection("dd.MM.yyyy", New Collections.Generic.Dictionary(Of String, String) From {{"ANA_DFT_SEL_SCR_SV", "X"}})
 
         Dim lContext As ISelContext = SELContextFactory.GetDefaultContext(SELTCaller.BExDialog, iArgs(1))
         With lContext.SelectionObject
@@ -45,6 +47,9 @@ Module Program
                 lForm.Text = iArgs(1)
                 lBox.Location = New Drawing.Point(12, 12)
                 lBox.Width = 260
+                ' Typing is allowed (in key display, Ctrl+K), hierarchy nodes included.
+                lBox.IsEditable = True
+                lBox.IsHierEditable = True
                 lForm.Controls.Add(lBox)
                 lBox.SelectorContext = lContext
                 lForm.ShowDialog()

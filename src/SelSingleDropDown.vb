@@ -24,7 +24,7 @@ Public Class SelSingleDropDown
         Get
             Dim selectedValue As API.ISelFullSelectedValue
             ' Only the first selected row is used; its Tag is expected to hold the selected value.
-            selectedValue = pSelectionView.SelectedRows(0).Tag
+            selectedValue = pSelectionView.SelectedRows(1).Tag
             FillSelections(selectedValue)
             Return pSelections
         End Get

@@ -270,6 +270,8 @@ Partial Public Class SelUICtrlDDBox
             ' Ctrl + T
             iEvents.Handled = True
             Me.ChangeDisplayFormat(SELTPresentation.TextOnly)
+        ElseIf iEvents.KeyCode = Keys.ControlKey Then
+            ' The Ctrl key's own press keeps the focus here for the K or T that follows.
         ElseIf Not Me.IsEditable OrElse Not Me.IsEditSupported Then
             Me.ttDDControl.SetToolTip(Me.cbxValueHelp, SELTexts.ManualEditingNotAllowed)
             Me.ttDDControl.AutoPopDelay = cAUTO_POP_DELAY

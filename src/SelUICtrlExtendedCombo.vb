@@ -45,6 +45,8 @@ Public Class SelUICtrlExtendedCombo
         ' An empty list leaves the current DropDownWidth unchanged; the width is recomputed on
         ' every drop-down.
         If lMaxwidth > 0 Then
+            ' Windows never shows the list narrower than the box; Mono does, so the box's width is the least.
+            lMaxwidth = Math.Max(lMaxwidth, Me.Width)
             Me.DropDownWidth = lMaxwidth
         End If
     End Sub

@@ -340,6 +340,14 @@ Public Class SelUIFormSettingsDialog
         ' Saving is opt-in every time the dialog opens.
         chkSaveSettings.Checked = False
 
+        ' Mono (unlike .NET) scales each page's groups after the page has grown with the scaled
+        ' tab control, which leaves them wider than the page; they are fitted to it again.
+        For Each lPage As TabPage In tbcSettings.TabPages
+            For Each lGroup As Control In lPage.Controls
+                lGroup.Width = lPage.ClientSize.Width - 2 * lGroup.Left
+            Next
+        Next
+
     End Sub
     Private Sub InitDisplayTypes()
         Dim lEntry As SelComboBoxEntry

@@ -952,6 +952,9 @@ Friend Class SelUIFormVariableHierarchy
 	End Sub
 
 	Private Sub cmbHierName_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbHierName.SelectedIndexChanged
+		' Mono (unlike .NET) raises this event with no selection when the version handler removes
+		' the selected entry; the entry it adds and selects next raises it again.
+		If cmbHierName.SelectedItem Is Nothing Then Return
 		OnHierNameChanged()
 		ValidateInput()
 		' Cleared after OnHierNameChanged has run, including any version change it caused, so
