@@ -307,8 +307,6 @@ Friend Class SelUICtrlTableView
 
         pSortComparer = New ListViewItemComparer()
         lvTableView.SmallImageList = com.sap.bi.et.common.BExSharedImageList.SmallImageList
-        ' Until a column is clicked SortingOrder is None and Compare returns 0 for every pair.
-        lvTableView.ListViewItemSorter = pSortComparer
 
         pDisplayMode = SelUIDisplayMode.Default
 
@@ -543,6 +541,9 @@ Friend Class SelUICtrlTableView
 
     Private Sub lvTableView_ColumnClick(ByVal iSender As System.Object, ByVal iEvents As System.Windows.Forms.ColumnClickEventArgs) Handles lvTableView.ColumnClick
 
+        ' The comparer is attached on the first click only: Mono's ListView sorts on every add
+        ' with an unstable sort, and a comparer that returns 0 would scramble the loaded order.
+        lvTableView.ListViewItemSorter = pSortComparer
         ' set sort column for comparer
         pSortComparer.ColumnIndex = iEvents.Column
 
