@@ -311,7 +311,10 @@ Friend Class SelUIToolSingleValuesController
                 eErrorValues.Clear()
                 ValidateValuesIfNeeded = lValidValues
             ElseIf Context.ExecutionMode = SELTExecutionMode.SELTSearchHelp Or
-                   Context.ExecutionMode = SELTExecutionMode.SELTFilter Then
+                   Context.ExecutionMode = SELTExecutionMode.SELTFilter Or
+                   Context.ExecutionMode = SELTExecutionMode.Default Then
+                ' The default mode reports invalid entries as the value field (SelUICtrlDDBox)
+                ' does in it, and keeps the valid ones.
                 Dim lFilteredErrorValues As New SelSelectedValues("dummy")
                 Dim lFilterValues As New SelSelectedValues("dummy")
                 Dim lSearchForKeyInInputStr As Boolean = Context.AllowContainsPattern
@@ -740,6 +743,11 @@ Friend Class SelUIToolSingleValuesController
         ' are tried in the order Ext, ExtKey, ExtText. NoText is handled like Text, and NoText
         ' is returned when none is supported.
         DetermineSearchTextType = SELTTextType.SELTNoText
+        ' The short, medium and long texts that the settings choose are texts as well.
+        Select Case iCurrentTextType
+            Case SELTTextType.ShortText, SELTTextType.MediumText, SELTTextType.LongText
+                iCurrentTextType = SELTTextType.SELTText
+        End Select
         If iCurrentTextType = SELTTextType.SELTText Then
             If iSelAttribute.SupportsSelectionOperators(SELTPresFormat.SELTPresFormatExt) Then
                 DetermineSearchTextType = SELTTextType.SELTText
