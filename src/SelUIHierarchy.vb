@@ -41,6 +41,10 @@ Friend Class SelUIHierarchy
         MyBase.New()
         mName = pFullHierarchy.TechName
         mVersion = pFullHierarchy.Version
+        ' The valid-to date of the full hierarchy (internal yyyyMMdd), when it has one.
+        If pFullHierarchy.DateTo IsNot Nothing AndAlso pFullHierarchy.DateTo.Trim() <> "" Then
+            mDateTo = Date.ParseExact(api.SELConvert.ToDateFormat(pFullHierarchy.DateTo, "yyyyMMdd"), "yyyyMMdd", Globalization.CultureInfo.InvariantCulture)
+        End If
         mInfoObject = pInfoObject
         mHierVerCollection = New Collection
 
