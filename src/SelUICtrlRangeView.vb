@@ -164,7 +164,7 @@ Friend Class SelUICtrlRangeView
                 End If
 
                 ' set operator visual
-                Dim pOp As SELTOperatorType = SELConvert.ToOperatorType(lNewCellLow.ValueOperator)
+                Dim pOp As SELTOperatorType = SELConvert.ToOperatorType(lSelection.ValueOperator)
                 ' Selects the first combo item of that operator type; if none matches, the
                 ' current selection stays.
                 Dim pOperator As SelUIOperator
