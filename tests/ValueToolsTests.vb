@@ -4,8 +4,10 @@ Imports System.Threading
 ''' <summary>
 ''' The single values and value ranges tools of the value dialog, driven as the dialog drives
 ''' them: the tool control with its controller on a context that SelUIDialog has loaded, or the
-''' controller the tool's handlers call.
+''' controller the tool's handlers call. They run apart from the other tests, whose forms share the
+''' image list and the personal data folder with them.
 ''' </summary>
+<Collection("ValueTools")>
 Public Class ValueToolsTests
 
     Public Sub New()
@@ -358,4 +360,8 @@ Public Class ValueToolsTests
     End Sub
 #End Region
 
+End Class
+
+<CollectionDefinition("ValueTools", DisableParallelization:=True)>
+Public Class ValueToolsCollection
 End Class
