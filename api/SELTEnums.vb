@@ -228,10 +228,12 @@ End Enum
 
 ''' <summary>
 ''' The kind of selector a context asks for. ListOfValues, Value and SELTOneField all name a
-''' list from which one value is picked.
+''' list from which one value is picked. TreeView and MemberDisplay name the dialog that shows
+''' the chosen members in its selection tree: SelUIDialog sets TreeView for pre-selections and
+''' the dialog controller opens MemberDisplay expanded. A new context has neither (0).
 ''' </summary>
 Public Enum SELTSelectorType
-    TreeView = 0
+    TreeView = 2
     ListOfValues = 1
     Value = 1
     SELTOneField = 1

@@ -3,8 +3,8 @@ Option Explicit On
 
 ''' <summary>
 ''' What a selector works on: the characteristic, its value source, the values chosen so far
-''' and how the selector behaves. A new context holds no selections yet, shows a tree view in
-''' no particular execution mode and lets the user expand and collapse.
+''' and how the selector behaves. A new context holds no selections yet, asks for no selector type
+''' in no particular execution mode and lets the user expand and collapse.
 ''' </summary>
 Public Class SelContext
     Implements ISelContext

@@ -65,8 +65,8 @@ Module Program
 
     ''' <summary>Shows a selector on the context and prints its answer and selections.</summary>
     Private Function Show(ByVal iSelector As ISelSelector, ByVal iContext As ISelContext) As Integer
-        iSelector.SelectorContext = iContext
         iSelector.Selections = iContext.Selections
+        iSelector.SelectorContext = iContext
         Console.WriteLine(iSelector.ShowSelector().ToString())
         PrintSelections(iSelector.Selections)
         Return 0

@@ -1727,6 +1727,9 @@ Partial Friend Class SelUIDialogForm
     Public Sub New()
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
+        ' Mono measures the designer's font 6 pixels wide instead of 5 and widens the controls on
+        ' load, past the fixed widths DoInitialLayout sets (the OK button fell off the form).
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then Me.AutoScale = False
 
         ' Add any initialization after the InitComponent() call
         Init()
@@ -1754,6 +1757,19 @@ Partial Friend Class SelUIDialogForm
         MyBase.WndProc(m)
 
     End Sub
+
+    ''' <summary>
+    ''' Enter clicks the add button while the direct input box has the focus. Mono moves the focus
+    ''' to the accept button before it clicks it, and the box's Leave has by then swapped the add
+    ''' button for OK, so Mono clicked nothing; this clicks it as .NET does.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        If keyData = Keys.Enter AndAlso AcceptButton Is btnAddToSel Then
+            btnAddToSel.PerformClick()
+            Return True
+        End If
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
 
 #End Region '"Methods"
 
