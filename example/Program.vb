@@ -15,6 +15,8 @@ Module Program
             Return 1
         End If
         Application.EnableVisualStyles()
+        ' SELECTOR_DATEMASK connects the host to its server with that date mask (e.g. dd.MM.yyyy).
+        If Environment.GetEnvironmentVariable("SELECTOR_DATEMASK") IsNot Nothing Then com.sap.bi.et.Communication.CommunicationFactory.SAPConnection = New com.sap.bi.et.Communication.ServerConnection(Environment.GetEnvironmentVariable("SELECTOR_DATEMASK"), Nothing)
 
         Dim lContext As ISelContext = SELContextFactory.GetDefaultContext(SELTCaller.BExDialog, iArgs(1))
         With lContext.SelectionObject

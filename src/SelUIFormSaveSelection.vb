@@ -129,6 +129,9 @@ Partial Friend Class SelUIFormSaveSelection
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
+        ' Mono closes a modal form as soon as a button hands it its DialogResult, before the
+        ' button's Click runs, so a refused name closed the dialog; OK closes it with Close().
+        btnOK.DialogResult = DialogResult.None
     End Sub
 
 #End Region 'Constructor
@@ -141,8 +144,7 @@ Partial Friend Class SelUIFormSaveSelection
             mResult.Overwrite = False
             If CheckErrors(edtName.Text) Then
                 mResult = Nothing
-                ' btnOK has DialogResult.OK set, so the click would close the dialog anyway;
-                ' resetting it to None keeps the form open after a duplicate-name error.
+                ' The form stays open after a duplicate-name error.
                 Me.DialogResult = DialogResult.None
                 Exit Sub
             End If
