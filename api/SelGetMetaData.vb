@@ -389,7 +389,7 @@ Public Class SelGetMetaData
             If lRow.BaseCharName <> "" Then
                 lInfoObjects.Add(lRow.BaseCharName)
             End If
-            If lRow.HierMultiplicity > 0 Then
+            If lRow.Allows("Hierarchies") Then
                 lInfoObjects.Add(cVERSION_OBJECT)
                 lInfoObjects.Add(cDATE_OBJECT)
             End If

@@ -75,9 +75,6 @@ Namespace com.sap.bi.et.selector.api
             lInfoObject.Text = Field(lElement, "text")
             lInfoObject.DataType = Field(lElement, "dataType")
             lInfoObject.Length = CInt(Field(lElement, "length", "0"))
-            lInfoObject.ValueMultiplicity = CInt(Field(lElement, "valueMultiplicity", "0"))
-            lInfoObject.RangeMultiplicity = CInt(Field(lElement, "rangeMultiplicity", "0"))
-            lInfoObject.HierMultiplicity = CInt(Field(lElement, "hierMultiplicity", "0"))
             lInfoObject.Options = Words(lElement, "allow")
             lInfoObject.TextTypes = Words(lElement, "texts")
             lInfoObject.Presentation = Field(lElement, "presentation")
@@ -89,7 +86,6 @@ Namespace com.sap.bi.et.selector.api
             lInfoObject.VersionDependent = Field(lElement, "versionDependent") = "true"
             lInfoObject.Compound = Field(lElement, "compound") = "true"
             lInfoObject.BaseCharName = Field(lElement, "baseChar")
-            lInfoObject.BaseHierarchy = Field(lElement, "baseHierarchy")
             For Each lAttributeElement As XElement In lElement.<attribute>
                 Dim lAttribute As New SelRfcAttribute
                 lAttribute.TechName = lAttributeElement.@name
@@ -148,7 +144,6 @@ Namespace com.sap.bi.et.selector.api
                 lHierarchy.TechName = lElement.@name
                 lHierarchy.Text = Field(lElement, "text")
                 lHierarchy.Version = Field(lElement, "version")
-                lHierarchy.DateFrom = Field(lElement, "dateFrom")
                 lHierarchy.DateTo = Field(lElement, "dateTo")
                 lHierarchy.Sid = CStr(lSid)
                 lHierarchies.Add(lHierarchy)
@@ -361,7 +356,6 @@ Namespace com.sap.bi.et.selector.api
                 Dim lNode As New SelRfcHierNode
                 lNode.NodeId = CStr(cNodes.Count + 1)
                 lNode.ParentId = iParentId
-                lNode.Level = iLevel
                 lNode.InfoObject = "0HIER_NODE"
                 lNode.Name = lElement.@name
                 lNode.ShortText = Field(lElement, "text")
@@ -375,7 +369,6 @@ Namespace com.sap.bi.et.selector.api
                 Dim lLeaf As New SelRfcHierNode
                 lLeaf.NodeId = CStr(cNodes.Count + 1)
                 lLeaf.ParentId = iParentId
-                lLeaf.Level = iLevel
                 lLeaf.InfoObject = iInfoObject
                 lLeaf.Name = lKey
                 If iTexts.ContainsKey(lKey) Then
@@ -494,14 +487,9 @@ Namespace com.sap.bi.et.selector.api
         ''' <summary>CHAR, NUMC or DATS (a date).</summary>
         Public DataType As String
         Public Length As Integer
-        ''' <summary>0 none, 1 single, 2 multiple.</summary>
-        Public ValueMultiplicity As Integer
-        Public RangeMultiplicity As Integer
-        Public HierMultiplicity As Integer
         ''' <summary>
-        ''' The allowed options: Values, ValueHelp, DirectInput, ExcludeOption, LowerCase,
-        ''' Variables, VariableOffset, VariableMaintenance, History, Favourites, Settings,
-        ''' Restrictions, Hierarchies, HierarchyVariables, OnlyHierarchies, TempHierJoin.
+        ''' What the server offers for the characteristic: DirectInput, LowerCase, VariableOffset,
+        ''' Hierarchies, HierarchyVariables, OnlyHierarchies, TempHierJoin.
         ''' </summary>
         Public Options As New List(Of String)
         ''' <summary>The text types the values have: Short, Medium, Long.</summary>
@@ -520,8 +508,6 @@ Namespace com.sap.bi.et.selector.api
         Public Compound As Boolean
         ''' <summary>The reference characteristic, "" when none.</summary>
         Public BaseCharName As String
-        ''' <summary>The hierarchy shown by default, "" when none.</summary>
-        Public BaseHierarchy As String
         Public Attributes As New List(Of SelRfcAttribute)
 
         Public Function Allows(ByVal iOption As String) As Boolean
@@ -558,19 +544,17 @@ Namespace com.sap.bi.et.selector.api
         Public TechName As String
         Public Text As String
         Public Version As String
-        Public DateFrom As String
         Public DateTo As String
         Public Sid As String
     End Class
 
     ''' <summary>
     ''' A hierarchy node: a text node (InfoObject 0HIER_NODE) or a leaf holding a value of the
-    ''' hierarchy's info object (Name is the value's key). Level is 1 for root nodes.
+    ''' hierarchy's info object (Name is the value's key).
     ''' </summary>
     Public Class SelRfcHierNode
         Public NodeId As String
         Public ParentId As String
-        Public Level As Integer
         Public InfoObject As String
         Public Name As String
         Public ShortText As String

@@ -4,7 +4,6 @@
 ''' has none in the sample data, and deleted again. They run apart from the other tests, whose
 ''' forms share the image list and the personal data folder with them.
 ''' </summary>
-<Collection("PersonalAndVariables")>
 Public Class PersonalAndVariablesTests
     Implements IDisposable
 
@@ -298,8 +297,4 @@ Public Class PersonalAndVariablesTests
     End Sub
 #End Region
 
-End Class
-
-<CollectionDefinition("PersonalAndVariables", DisableParallelization:=True)>
-Public Class PersonalAndVariablesCollection
 End Class

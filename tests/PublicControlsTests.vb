@@ -7,7 +7,6 @@ Imports System.Reflection
 ''' a modal window that opens (the value dialog, a message box) is answered at once. The tests
 ''' change shared state (personal data folder, host connection, registry), so they run apart.
 ''' </summary>
-<Collection("PublicControls")>
 Public Class PublicControlsTests
     Implements IDisposable
 
@@ -482,8 +481,4 @@ Public Class PublicControlsTests
     End Sub
 #End Region
 
-End Class
-
-<CollectionDefinition("PublicControls", DisableParallelization:=True)>
-Public Class PublicControlsCollection
 End Class

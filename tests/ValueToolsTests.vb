@@ -7,7 +7,6 @@ Imports System.Threading
 ''' controller the tool's handlers call. They run apart from the other tests, whose forms share the
 ''' image list and the personal data folder with them.
 ''' </summary>
-<Collection("ValueTools")>
 Public Class ValueToolsTests
 
     Public Sub New()
@@ -360,8 +359,4 @@ Public Class ValueToolsTests
     End Sub
 #End Region
 
-End Class
-
-<CollectionDefinition("ValueTools", DisableParallelization:=True)>
-Public Class ValueToolsCollection
 End Class
