@@ -22,6 +22,13 @@ Public Class SelUIFormSettingsDialog
     ''' Init runs only here, so SelectorContext must be set before the form is shown. A context
     ''' set later does not refresh the controls.
     ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        ' Mono measures the designer's font 6 pixels wide instead of 5 and widens the controls,
+        ' so that the pages' groups outgrew their pages (as in SelUIDialogForm).
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then Me.AutoScale = False
+    End Sub
+
     Private Sub SelUIFormSettingsDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Init()
@@ -339,14 +346,6 @@ Public Class SelUIFormSettingsDialog
 
         ' Saving is opt-in every time the dialog opens.
         chkSaveSettings.Checked = False
-
-        ' Mono (unlike .NET) scales each page's groups after the page has grown with the scaled
-        ' tab control, which leaves them wider than the page; they are fitted to it again.
-        For Each lPage As TabPage In tbcSettings.TabPages
-            For Each lGroup As Control In lPage.Controls
-                lGroup.Width = lPage.ClientSize.Width - 2 * lGroup.Left
-            Next
-        Next
 
     End Sub
     Private Sub InitDisplayTypes()
