@@ -31,7 +31,8 @@ Namespace com.sap.bi.et.selector.api
         Private Shared mPersonalDataFolder As String = _
             Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Selector")
 
-        Private mUser As String = Environment.UserName
+        ' The user logged on to the server; names the personal file.
+        Private ReadOnly mUser As String = Environment.UserName
 #End Region
 
 #Region "Properties"
@@ -45,18 +46,6 @@ Namespace com.sap.bi.et.selector.api
             End Get
             Set(ByVal iValue As String)
                 mPersonalDataFolder = iValue
-            End Set
-        End Property
-
-        ''' <summary>
-        ''' The user logged on to the server; names the personal file. Default: the Windows user.
-        ''' </summary>
-        Public Property User() As String
-            Get
-                Return mUser
-            End Get
-            Set(ByVal iValue As String)
-                mUser = iValue
             End Set
         End Property
 #End Region
@@ -381,7 +370,7 @@ Namespace com.sap.bi.et.selector.api
         End Sub
 
         Private Function PersonalFilePath() As String
-            Return Path.Combine(PersonalDataFolder, User & ".xml")
+            Return Path.Combine(PersonalDataFolder, mUser & ".xml")
         End Function
 
         Private Function LoadPersonalFile() As XDocument

@@ -326,24 +326,13 @@ Namespace Syncfusion.Windows.Forms.Tools
     End Class
 
     ''' <summary>
-    ''' The children of a node (owned), or a plain list of nodes that stay where they are
-    ''' (free-standing, made with New). Enumeration walks a copy, so the loop body may change the
-    ''' collection.
+    ''' A list of nodes, read by index or enumerated. Enumeration walks a copy, so the loop body
+    ''' may change the list.
     ''' </summary>
-    Public Class TreeNodeAdvCollection
+    Public MustInherit Class TreeNodeAdvList
         Implements IEnumerable(Of TreeNodeAdv)
 
-        Private ReadOnly mOwner As TreeNodeAdv
-        Private ReadOnly mList As New List(Of TreeNodeAdv)
-
-        Public Sub New()
-            MyBase.New()
-        End Sub
-
-        Friend Sub New(ByVal pOwner As TreeNodeAdv)
-            MyBase.New()
-            mOwner = pOwner
-        End Sub
+        Protected ReadOnly mList As New List(Of TreeNodeAdv)
 
         Public ReadOnly Property Count() As Integer
             Get
@@ -356,6 +345,34 @@ Namespace Syncfusion.Windows.Forms.Tools
                 Return mList(pIndex)
             End Get
         End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of TreeNodeAdv) Implements IEnumerable(Of TreeNodeAdv).GetEnumerator
+            Return DirectCast(mList.ToArray(), IEnumerable(Of TreeNodeAdv)).GetEnumerator()
+        End Function
+
+        Private Function GetEnumeratorUntyped() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The children of a node (owned), or a plain list of nodes that stay where they are
+    ''' (free-standing, made with New).
+    ''' </summary>
+    Public Class TreeNodeAdvCollection
+        Inherits TreeNodeAdvList
+
+        Private ReadOnly mOwner As TreeNodeAdv
+
+        Public Sub New()
+            MyBase.New()
+        End Sub
+
+        Friend Sub New(ByVal pOwner As TreeNodeAdv)
+            MyBase.New()
+            mOwner = pOwner
+        End Sub
 
         ''' <summary>
         ''' Owned: the node becomes the last child, leaving its former parent. Free-standing: the
@@ -406,14 +423,6 @@ Namespace Syncfusion.Windows.Forms.Tools
             Return mList.GetRange(pIndex, pCount).ToArray()
         End Function
 
-        Public Function GetEnumerator() As IEnumerator(Of TreeNodeAdv) Implements IEnumerable(Of TreeNodeAdv).GetEnumerator
-            Return DirectCast(mList.ToArray(), IEnumerable(Of TreeNodeAdv)).GetEnumerator()
-        End Function
-
-        Private Function GetEnumeratorUntyped() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
-
         Private Sub OnChanged(ByVal pRemoved As Boolean)
             If mOwner Is Nothing Then Return
             Dim lTree As TreeViewAdv = mOwner.TreeView
@@ -433,10 +442,9 @@ Namespace Syncfusion.Windows.Forms.Tools
     ''' while events were suspended.
     ''' </summary>
     Public Class SelectedNodesCollection
-        Implements IEnumerable(Of TreeNodeAdv)
+        Inherits TreeNodeAdvList
 
         Private ReadOnly mOwner As TreeViewAdv
-        Private ReadOnly mList As New List(Of TreeNodeAdv)
         Private mSuspendCount As Integer
         Private mChangedWhileSuspended As Boolean
 
@@ -447,18 +455,6 @@ Namespace Syncfusion.Windows.Forms.Tools
                 mList.AddRange(pNodes)
             End If
         End Sub
-
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return mList.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal pIndex As Integer) As TreeNodeAdv
-            Get
-                Return mList(pIndex)
-            End Get
-        End Property
 
         ''' <summary>
         ''' Appends the node; a node already selected stays where it is.
@@ -501,14 +497,6 @@ Namespace Syncfusion.Windows.Forms.Tools
                 End If
             End If
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of TreeNodeAdv) Implements IEnumerable(Of TreeNodeAdv).GetEnumerator
-            Return DirectCast(mList.ToArray(), IEnumerable(Of TreeNodeAdv)).GetEnumerator()
-        End Function
-
-        Private Function GetEnumeratorUntyped() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
         ''' <summary>
         ''' Replaces the whole selection without an event.

@@ -54,20 +54,20 @@ Namespace Syncfusion.Windows.Forms.Tools.XPMenus
 #Region "Lists"
 
     ''' <summary>
-    ''' The items of a toolbar or of a ParentBarItem; its holder rebuilds its view on each change.
+    ''' A collection that tells its holder of each change, so that the holder rebuilds its view.
     ''' </summary>
-    Public Class BarItemCollection
-        Inherits Collection(Of BarItem)
+    Public Class NotifyingCollection(Of T)
+        Inherits Collection(Of T)
 
         Friend Event Changed As EventHandler
 
-        Public Sub AddRange(ByVal pItems As IEnumerable(Of BarItem))
-            For Each lItem As BarItem In pItems
+        Public Sub AddRange(ByVal pItems As IEnumerable(Of T))
+            For Each lItem As T In pItems
                 Add(lItem)
             Next
         End Sub
 
-        Protected Overrides Sub InsertItem(ByVal pIndex As Integer, ByVal pItem As BarItem)
+        Protected Overrides Sub InsertItem(ByVal pIndex As Integer, ByVal pItem As T)
             MyBase.InsertItem(pIndex, pItem)
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
@@ -77,7 +77,7 @@ Namespace Syncfusion.Windows.Forms.Tools.XPMenus
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
 
-        Protected Overrides Sub SetItem(ByVal pIndex As Integer, ByVal pItem As BarItem)
+        Protected Overrides Sub SetItem(ByVal pIndex As Integer, ByVal pItem As T)
             MyBase.SetItem(pIndex, pItem)
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
@@ -90,38 +90,17 @@ Namespace Syncfusion.Windows.Forms.Tools.XPMenus
     End Class
 
     ''' <summary>
+    ''' The items of a toolbar or of a ParentBarItem.
+    ''' </summary>
+    Public Class BarItemCollection
+        Inherits NotifyingCollection(Of BarItem)
+    End Class
+
+    ''' <summary>
     ''' Item indexes with a separator before them. Indexes past the last item draw nothing.
     ''' </summary>
     Public Class SeparatorIndexCollection
-        Inherits Collection(Of Integer)
-
-        Friend Event Changed As EventHandler
-
-        Public Sub AddRange(ByVal pIndices As IEnumerable(Of Integer))
-            For Each lIndex As Integer In pIndices
-                Add(lIndex)
-            Next
-        End Sub
-
-        Protected Overrides Sub InsertItem(ByVal pIndex As Integer, ByVal pItem As Integer)
-            MyBase.InsertItem(pIndex, pItem)
-            RaiseEvent Changed(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub RemoveItem(ByVal pIndex As Integer)
-            MyBase.RemoveItem(pIndex)
-            RaiseEvent Changed(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub SetItem(ByVal pIndex As Integer, ByVal pItem As Integer)
-            MyBase.SetItem(pIndex, pItem)
-            RaiseEvent Changed(Me, EventArgs.Empty)
-        End Sub
-
-        Protected Overrides Sub ClearItems()
-            MyBase.ClearItems()
-            RaiseEvent Changed(Me, EventArgs.Empty)
-        End Sub
+        Inherits NotifyingCollection(Of Integer)
 
         ''' <summary>
         ''' Fills pTarget with the shown items of pItems, with the separators before them.
