@@ -5,22 +5,15 @@
 ''' file goes to a temporary folder.
 ''' </summary>
 Public Class DialogJobsTests
-    Implements IDisposable
+    Inherits PersonalDataTests
 
     Private Const cSINGLE_VARIABLE As String = "Country (single value) [ZCOUNTRY_SV]"
-    Private ReadOnly mFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "DialogJobsTests" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly mOldFolder As String = SelRfcInterface.PersonalDataFolder
     Private mDialog As SelUIDialog
     Private mForm As SelUIDialogForm
 
-    Public Sub New()
-        SelRfcInterface.PersonalDataFolder = mFolder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         If mForm IsNot Nothing AndAlso Not mForm.IsDisposed Then mForm.Close()
-        SelRfcInterface.PersonalDataFolder = mOldFolder
-        If IO.Directory.Exists(mFolder) Then IO.Directory.Delete(mFolder, True)
+        MyBase.Dispose()
     End Sub
 
 #Region "Helpers"

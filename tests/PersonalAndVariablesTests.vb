@@ -5,19 +5,8 @@
 ''' forms share the image list and the personal data folder with them.
 ''' </summary>
 Public Class PersonalAndVariablesTests
-    Implements IDisposable
+    Inherits PersonalDataTests
 
-    Private ReadOnly mFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "SelectorTests" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly mOldFolder As String = SelRfcInterface.PersonalDataFolder
-
-    Public Sub New()
-        SelRfcInterface.PersonalDataFolder = mFolder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        SelRfcInterface.PersonalDataFolder = mOldFolder
-        If IO.Directory.Exists(mFolder) Then IO.Directory.Delete(mFolder, True)
-    End Sub
 
 #Region "Helpers"
     ''' <summary>A context as the example host sets it, loaded as SelUIDialog loads a new one.</summary>

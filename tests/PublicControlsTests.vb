@@ -8,25 +8,21 @@ Imports System.Reflection
 ''' change shared state (personal data folder, host connection, registry), so they run apart.
 ''' </summary>
 Public Class PublicControlsTests
-    Implements IDisposable
+    Inherits PersonalDataTests
 
-    Private ReadOnly mFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "SelectorTests" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly mOldFolder As String = SelRfcInterface.PersonalDataFolder
     Private ReadOnly mForms As New List(Of Form)
 
     Public Sub New()
-        SelRfcInterface.PersonalDataFolder = mFolder
         ' As the example host: connected, with a date mask, starting the dialog on single values.
         com.sap.bi.et.Communication.CommunicationFactory.SAPConnection = New com.sap.bi.et.Communication.ServerConnection("dd.MM.yyyy", New Dictionary(Of String, String) From {{"ANA_DFT_SEL_SCR_SV", "X"}})
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         For Each lForm As Form In mForms
             lForm.Dispose()
         Next
-        SelRfcInterface.PersonalDataFolder = mOldFolder
         com.sap.bi.et.Communication.CommunicationFactory.SAPConnection = Nothing
-        If IO.Directory.Exists(mFolder) Then IO.Directory.Delete(mFolder, True)
+        MyBase.Dispose()
     End Sub
 
 #Region "Helpers"

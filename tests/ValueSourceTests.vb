@@ -3,19 +3,8 @@
 ''' user's personal file goes to a temporary folder.
 ''' </summary>
 Public Class ValueSourceTests
-    Implements IDisposable
+    Inherits PersonalDataTests
 
-    Private ReadOnly mFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "SelectorTests" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly mOldFolder As String = SelRfcInterface.PersonalDataFolder
-
-    Public Sub New()
-        SelRfcInterface.PersonalDataFolder = mFolder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        SelRfcInterface.PersonalDataFolder = mOldFolder
-        If IO.Directory.Exists(mFolder) Then IO.Directory.Delete(mFolder, True)
-    End Sub
 
     ''' <summary>A context on the sample characteristic, loaded as SelUIDialog loads a new one.</summary>
     Private Shared Function DialogContext() As ISelContext

@@ -4,15 +4,11 @@ Imports System.Threading
 ''' <summary>
 ''' The single values and value ranges tools of the value dialog, driven as the dialog drives
 ''' them: the tool control with its controller on a context that SelUIDialog has loaded, or the
-''' controller the tool's handlers call. They run apart from the other tests, whose forms share the
-''' image list and the personal data folder with them.
+''' controller the tool's handlers call. Their personal data folder holds no files (the tools write
+''' none), so the backend's own settings apply.
 ''' </summary>
 Public Class ValueToolsTests
-
-    Public Sub New()
-        ' A folder without personal files (the tools write none): the backend's own settings apply.
-        SelRfcInterface.PersonalDataFolder = IO.Path.Combine(IO.Path.GetTempPath(), "ValueToolsTests" & Guid.NewGuid().ToString("N"))
-    End Sub
+    Inherits PersonalDataTests
 
 #Region "Helpers"
     ''' <summary>
