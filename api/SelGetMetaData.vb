@@ -1062,8 +1062,7 @@ Public Class SelGetMetaData
 
     ''' <summary>A typed key in upper case, unless the characteristic allows lower case.</summary>
     Private Function ToKeyCase(ByVal iKey As String, ByVal iInfoObject As ISelInfoObject) As String
-        Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iInfoObject.TechName)
-        If iKey Is Nothing OrElse (lRow IsNot Nothing AndAlso lRow.Allows("LowerCase")) Then
+        If iKey Is Nothing OrElse iInfoObject.AllowLowerCase Then
             Return iKey
         End If
         Return iKey.ToUpperInvariant()
