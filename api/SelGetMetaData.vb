@@ -165,7 +165,7 @@ Public Class SelGetMetaData
     ''' the writable Allow* flags) stay as they are. OKNotAllLoaded when the backend does not know it.
     ''' </summary>
     Public Overridable Function LoadInfoObject(ByVal iTechName As String, ByVal iInfoObject As ISelInfoObject) As SELTProcessResult Implements ISelDataProvider.LoadInfoObject
-        Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iTechName)
+        Dim lRow As SelRfcInfoObject = InfoObjectRow(iTechName)
         Dim lInfoObject As SelInfoObject = TryCast(iInfoObject, SelInfoObject)
         If lRow Is Nothing OrElse lInfoObject Is Nothing Then
             Return SELTProcessResult.OKNotAllLoaded
@@ -206,7 +206,7 @@ Public Class SelGetMetaData
             Dim lAttributeRow As SelRfcAttribute = lRow.Attributes(lIndex)
             If Not lInfoObject.Attributes.Contains(lAttributeRow.TechName) Then
                 Dim lAttribute As New SelAttribute(lAttributeRow.TechName)
-                Dim lAttributeObject As SelRfcInfoObject = mRfc.ReadInfoObject(lAttributeRow.TechName)
+                Dim lAttributeObject As SelRfcInfoObject = InfoObjectRow(lAttributeRow.TechName)
                 lAttribute.DisplayText = lAttributeRow.Text
                 lAttribute.Visible = lAttributeRow.Visible
                 lAttribute.Position = lIndex
@@ -230,7 +230,7 @@ Public Class SelGetMetaData
             Return SELTProcessResult.OKNotAllLoaded
         End If
         lHierarchies.Clear()
-        For Each lRow As SelRfcHierarchy In mRfc.ReadHierarchies(iTechName)
+        For Each lRow As SelRfcHierarchy In Cached("Hierarchies " & iTechName, Function() mRfc.ReadHierarchies(iTechName))
             lHierarchies.Add(ToHierarchy(lRow))
         Next
         Return SELTProcessResult.OK
@@ -384,7 +384,7 @@ Public Class SelGetMetaData
         Dim lVariables As New SelVariables
         Dim lInfoObjects As New List(Of String)
         lInfoObjects.Add(iInfoObject.TechName)
-        Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iInfoObject.TechName)
+        Dim lRow As SelRfcInfoObject = InfoObjectRow(iInfoObject.TechName)
         If lRow IsNot Nothing Then
             If lRow.BaseCharName <> "" Then
                 lInfoObjects.Add(lRow.BaseCharName)
@@ -395,7 +395,7 @@ Public Class SelGetMetaData
             End If
         End If
 
-        For Each lVariableRow As SelRfcVariable In mRfc.ReadVariables(Nothing)
+        For Each lVariableRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables(Nothing))
             If lInfoObjects.Contains(lVariableRow.InfoObject) Then
                 lVariables.Add(ToVariable(lVariableRow))
             End If
@@ -410,7 +410,7 @@ Public Class SelGetMetaData
     ''' </summary>
     Public Sub GetValuesForVariables(ByVal iInfoObject As ISelInfoObject, ByVal iVariables As ISelVariables, ByRef cValues As ISelFullSelectedValues) Implements ISelGetMetaData.GetValuesForVariables
         Dim lRows As New Dictionary(Of String, SelRfcVariable)
-        For Each lRow As SelRfcVariable In mRfc.ReadVariables(Nothing)
+        For Each lRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables(Nothing))
             lRows(lRow.TechName) = lRow
         Next
 
@@ -553,7 +553,7 @@ Public Class SelGetMetaData
         Dim lValueSet As SelRfcPersonalValue = FindValueSet(lRows, iKey)
         If lValueSet Is Nothing Then
             lValueSet = New SelRfcPersonalValue
-            lValueSet.ValueSetId = NewValueSetId(lRows)
+            lValueSet.ValueSetId = NewValueSetId(lRows.Concat(mRfc.ReadHistory(iInfoObject.TechName)))
             lRows.Add(lValueSet)
         End If
         lValueSet.Key = lValueSet.ValueSetId
@@ -571,8 +571,8 @@ Public Class SelGetMetaData
     End Sub
 
     ''' <summary>
-    ''' Deletes the saved value set iValueSetId of the characteristic. Favourites is left to the
-    ''' caller.
+    ''' Deletes the saved value set iValueSetId of the characteristic, with its entries in the
+    ''' history. Favourites and History are left to the caller.
     ''' </summary>
     Public Sub DeleteFavourites(ByVal iInfoObject As ISelInfoObject, ByVal iFilter As SelPersFilterCondition(), ByVal iUser As String, ByVal iValueSetId As String) Implements ISelGetMetaData.DeleteFavourites
         Dim lRows As List(Of SelRfcPersonalValue) = mRfc.ReadFavourites(iInfoObject.TechName)
@@ -580,6 +580,9 @@ Public Class SelGetMetaData
         If lValueSet IsNot Nothing Then
             lRows.Remove(lValueSet)
             mRfc.WriteFavourites(iInfoObject.TechName, lRows)
+            Dim lHistory As List(Of SelRfcPersonalValue) = mRfc.ReadHistory(iInfoObject.TechName)
+            lHistory.RemoveAll(Function(iRow As SelRfcPersonalValue) ToPersValFlag(iRow.LowFlag) = SELTPersValFlag.ValueSet AndAlso iRow.ValueSetId = iValueSetId)
+            mRfc.WriteHistory(iInfoObject.TechName, lHistory)
         End If
     End Sub
 #End Region
@@ -683,7 +686,7 @@ Public Class SelGetMetaData
     ''' iOnlyAuthorized only the values the user is authorized for.
     ''' </summary>
     Protected Overridable Function ReadValueRows(ByVal iInfoObjectName As String, ByVal iOnlyAuthorized As Boolean) As List(Of SelRfcValue)
-        Return mRfc.ReadMasterData(iInfoObjectName, iOnlyAuthorized)
+        Return Cached("MasterData " & iInfoObjectName & " " & iOnlyAuthorized, Function() mRfc.ReadMasterData(iInfoObjectName, iOnlyAuthorized))
     End Function
 
     ''' <summary>
@@ -746,7 +749,26 @@ Public Class SelGetMetaData
         If iHierarchy Is Nothing Then
             Return New List(Of SelRfcHierNode)
         End If
-        Return mRfc.ReadHierarchyNodes(iInfoObjectName, iHierarchy.TechName, iHierarchy.Version, iHierarchy.DateTo)
+        Return Cached(String.Join(" ", "Nodes", iInfoObjectName, iHierarchy.TechName, iHierarchy.Version, iHierarchy.DateTo), _
+                      Function() mRfc.ReadHierarchyNodes(iInfoObjectName, iHierarchy.TechName, iHierarchy.Version, iHierarchy.DateTo))
+    End Function
+
+    ''' <summary>The backend's row of the info object; Nothing when it has none.</summary>
+    Private Function InfoObjectRow(ByVal iTechName As String) As SelRfcInfoObject
+        Return Cached("InfoObject " & iTechName, Function() mRfc.ReadInfoObject(iTechName))
+    End Function
+
+    ''' <summary>
+    ''' The rows SELDataCache keeps under iKey; read with iRead from the backend and kept there
+    ''' when it keeps none (after ClearCache).
+    ''' </summary>
+    Private Shared Function Cached(Of T As Class)(ByVal iKey As String, ByVal iRead As Func(Of T)) As T
+        Dim lRows As T = TryCast(SELDataCache.GetEntry(iKey), T)
+        If lRows Is Nothing Then
+            lRows = iRead()
+            SELDataCache.SetEntry(iKey, lRows)
+        End If
+        Return lRows
     End Function
 
     ''' <summary>
@@ -777,7 +799,7 @@ Public Class SelGetMetaData
 
     ''' <summary>The hierarchy of that name (the first version and period); Nothing when none.</summary>
     Private Function FindHierarchy(ByVal iInfoObjectName As String, ByVal iHierarchyName As String) As ISelHierarchy
-        For Each lRow As SelRfcHierarchy In mRfc.ReadHierarchies(iInfoObjectName)
+        For Each lRow As SelRfcHierarchy In Cached("Hierarchies " & iInfoObjectName, Function() mRfc.ReadHierarchies(iInfoObjectName))
             If lRow.TechName = iHierarchyName Then
                 Return ToHierarchy(lRow)
             End If
@@ -869,7 +891,7 @@ Public Class SelGetMetaData
 
     ''' <summary>True when the values of the info object compare as numbers.</summary>
     Private Function IsNumericObject(ByVal iInfoObjectName As String) As Boolean
-        Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iInfoObjectName)
+        Dim lRow As SelRfcInfoObject = InfoObjectRow(iInfoObjectName)
         Return lRow IsNot Nothing AndAlso SELConvert.isDataTypeNumeric(lRow.DataType)
     End Function
 
@@ -952,22 +974,27 @@ Public Class SelGetMetaData
 
     ''' <summary>
     ''' True when iFilter admits the personal value: no filter (or an empty one) admits all, a
-    ''' value set is always admitted (its values are filtered when read). Otherwise one condition
-    ''' must name its kind (ConcatenatedValue counts as Value) and its sign, and a condition for
-    ''' single values (SVAR, ALL) admits only the operator EQ.
+    ''' value set is always admitted (its values are filtered when read). Otherwise, as in a
+    ''' selection, a condition matches the values of its kind (ConcatenatedValue counts as Value),
+    ''' included or excluded ones alike, a condition for single values (SVAR, ALL) only those with
+    ''' the operator EQ; a matching Positive condition admits the value, a Negative one leaves it out.
     ''' </summary>
     Private Shared Function PassesFilter(ByVal iValue As ISelPersonalValue, ByVal iFilter As SelPersFilterCondition()) As Boolean
         If iFilter Is Nothing OrElse iFilter.Length = 0 OrElse iValue.LowFlag = SELTPersValFlag.ValueSet Then
             Return True
         End If
+        Dim lAdmitted As Boolean = False
         For Each lCondition As SelPersFilterCondition In iFilter
-            If KindOf(lCondition.ValueFlag) = KindOf(iValue.LowFlag) AndAlso lCondition.Sign = iValue.Sign _
+            If KindOf(lCondition.ValueFlag) = KindOf(iValue.LowFlag) _
                AndAlso (iValue.Operator = SELTOperatorType.EQ OrElse _
                         (lCondition.ParameterSelection <> SELTParameterSelection.SVAR AndAlso lCondition.ParameterSelection <> SELTParameterSelection.ALL)) Then
-                Return True
+                If lCondition.Sign = SELTSignType.Negative Then
+                    Return False
+                End If
+                lAdmitted = True
             End If
         Next
-        Return False
+        Return lAdmitted
     End Function
 
     Private Shared Function KindOf(ByVal iFlag As SELTPersValFlag) As SELTPersValFlag
@@ -1032,7 +1059,7 @@ Public Class SelGetMetaData
         If String.IsNullOrEmpty(iKey) Then
             Return False
         End If
-        Dim lRow As SelRfcInfoObject = mRfc.ReadInfoObject(iInfoObject.TechName)
+        Dim lRow As SelRfcInfoObject = InfoObjectRow(iInfoObject.TechName)
         If lRow Is Nothing Then
             cInternal = iKey
             cExternal = iKey
@@ -1190,7 +1217,7 @@ Public Class SelGetMetaData
     ''' </summary>
     Private Function ToVariable(ByVal iRow As SelRfcVariable) As SelVariable
         Dim lVariable As New SelVariable(iRow.TechName, iRow.TechName)
-        Dim lInfoObject As SelRfcInfoObject = mRfc.ReadInfoObject(iRow.InfoObject)
+        Dim lInfoObject As SelRfcInfoObject = InfoObjectRow(iRow.InfoObject)
         lVariable.DisplayText = iRow.Text
         lVariable.LongText = iRow.Text
         lVariable.IsContextFree = iRow.ContextFree
@@ -1372,8 +1399,8 @@ Public Class SelGetMetaData
         Return iRows.Find(Function(iRow As SelRfcPersonalValue) iRow.ValueSetId = iValueSetId)
     End Function
 
-    ''' <summary>One more than the highest numeric value set id held; "1" for the first.</summary>
-    Private Shared Function NewValueSetId(ByVal iRows As List(Of SelRfcPersonalValue)) As String
+    ''' <summary>One more than the highest numeric value set id iRows hold; "1" for the first.</summary>
+    Private Shared Function NewValueSetId(ByVal iRows As IEnumerable(Of SelRfcPersonalValue)) As String
         Dim lHighest As Integer = 0
         For Each lRow As SelRfcPersonalValue In iRows
             Dim lId As Integer

@@ -122,13 +122,13 @@ Public Class PersonalAndVariablesTests
     End Function
 
     ''' <summary>
-    ''' Saves DE and FR as the new favourite "Core", as the dialog's save does; the favourites
+    ''' Saves DE and, excluded, FR as the new favourite "Core", as the dialog's save does; the favourites
     ''' tool's controller.
     ''' </summary>
     Private Shared Function CoreFavourites(ByVal iContext As ISelContext) As SelUIToolPersonalSelectionController
         Dim lResult As New SelUISaveSelectionResult
         lResult.Value = New SelUIKeyTextValue("", "Core")
-        Call New SelUIDialogController(iContext).SaveSelectionAsFavorite(Selection(iContext, "DE;FR"), lResult)
+        Call New SelUIDialogController(iContext).SaveSelectionAsFavorite(Selection(iContext, "DE;!FR"), lResult)
         Return PersonalController(iContext, SelUIToolType.Favorites)
     End Function
 
@@ -212,7 +212,7 @@ Public Class PersonalAndVariablesTests
         Dim lContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
         Dim lFavourites As SelUIToolPersonalSelectionController = CoreFavourites(lContext)
         Dim lDialogController As New SelUIDialogController(lContext)
-        lDialogController.AddToSelection(Selection(lContext, "AR"))
+        lDialogController.AddToSelection(Selection(lContext, "!AR"))
         lDialogController.UpdateHistory(lDialogController.Selection)
         Dim lDetails As SelUITreeNodes = Nothing
         AddHandler lFavourites.ValueSetDetailsLoaded, Sub(iNodes As SelUITreeNodes, iParentId As String) lDetails = iNodes
@@ -227,19 +227,24 @@ Public Class PersonalAndVariablesTests
     End Sub
 
     <Fact>
-    Public Sub DeletedFavouriteLeavesTheValueSourceAndTheList()
+    Public Sub DeletedFavouriteLeavesTheValueSourceTheListAndTheHistory()
         Dim lContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
         Dim lFavourites As SelUIToolPersonalSelectionController = CoreFavourites(lContext)
         Dim lChanged As Boolean = False
         AddHandler lFavourites.FavoritesViewChanged, Sub() lChanged = True
+        Dim lSets As SelUITreeNodes = LoadedNodes(lFavourites)
+        SelUIUtil.InitAll()
+        Call New SelUIDialogController(lContext).UpdateHistory(lContext.ValueSource.Favourites)
 
-        lFavourites.DeleteFavorite(LoadedNodes(lFavourites))
+        lFavourites.DeleteFavorite(lSets)
 
         Assert.True(lChanged)
         lFavourites.ClearCache()
         Assert.Equal("", Keys(LoadedNodes(lFavourites)))
         lContext.ValueSource.LoadFavourites(lContext.SelectionObject, Nothing, "U")
         Assert.Equal(0, lContext.ValueSource.Favourites.Count)
+        CoreFavourites(lContext)
+        Assert.Equal("", Keys(LoadedNodes(PersonalController(lContext, SelUIToolType.History))))
     End Sub
 
     <Fact>
@@ -259,6 +264,7 @@ Public Class PersonalAndVariablesTests
         Assert.Equal(2, lResult.Count)
         Assert.Equal("DE", lResult(0).ValueLowExt)
         Assert.Equal("France", lResult(1).ValueLowText)
+        Assert.Equal("E", lResult(1).ValueSign)
         Assert.True(lFavourites.UsedValueSets.Contains(CType(CType(lChosen(1).Tag, SelUISelectionItem).Tag, ISelPersonalValue).Key))
     End Sub
 
