@@ -704,6 +704,9 @@ DDPreSelectionDone:
             If Not Me.cbxValueHelp.Items.Contains(oEntry) Then
                 Me.cbxValueHelp.Items.Add(oEntry)
             End If
+            ' Mono, unlike .NET, keeps the selected index when an entry is inserted before it, so the
+            ' new entry may already hold it under the old text; it is then unselected first.
+            If Me.cbxValueHelp.SelectedItem Is oEntry Then Me.cbxValueHelp.SelectedIndex = -1
             Me.cbxValueHelp.SelectedItem = oEntry
         End If
 

@@ -93,6 +93,24 @@ Public Class ValueToolsTests
         Return lCaptions
     End Function
 
+    ''' <summary>Clicks the box's value help button; in the value dialog it opens, picks the row of iKey and OK.</summary>
+    Private Shared Sub PickInValueHelp(ByVal iBox As SelUICtrlDDBox, ByVal iKey As String)
+        Using lTimer As New Windows.Forms.Timer With {.Interval = 50}
+            AddHandler lTimer.Tick, Sub()
+                                        For Each lDialog As SelUIDialogForm In Application.OpenForms.OfType(Of SelUIDialogForm)().Where(Function(iForm) iForm.Modal AndAlso iForm.Visible).ToArray()
+                                            For Each lItem As ListViewItem In CType(lDialog.pnlAreaMiddleLeft.Controls.OfType(Of SelUICtrlToolSingleValues)().Single().pnlViewContainer.Controls(0), SelUICtrlTableView).lvTableView.Items
+                                                If CType(lItem.Tag, ISelUITableRow).Value.Key = iKey Then
+                                                    lItem.Selected = True
+                                                    lDialog.btnOK.PerformClick()
+                                                End If
+                                            Next
+                                        Next
+                                    End Sub
+            lTimer.Start()
+            iBox.cmdValueHelp.PerformClick()
+        End Using
+    End Sub
+
     Private Shared Function Hierarchy(ByVal iController As SelUIToolSingleValuesController, ByVal iName As String, ByVal iDateTo As String) As SelUIHierarchy
         For Each lHierarchy As SelUIHierarchy In iController.Hierarchies
             If Not lHierarchy.IsFlatList() AndAlso lHierarchy.Name = iName AndAlso lHierarchy.FullHierarchy.DateTo = iDateTo Then Return lHierarchy
@@ -315,7 +333,7 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
-    Public Sub RangeBoxReadsATypedKeyAsThatValue()
+    Public Sub RangeBoxReadsATypedKeyAndShowsTheValuePickedInItsValueHelp()
         Dim lTool As SelUICtrlToolRanges = Nothing
         Dim lView As SelUICtrlRangeView = RangeView(DialogContext("0COUNTRY"), lTool)
         Try
@@ -323,6 +341,10 @@ Public Class ValueToolsTests
             lView.pCtrlLowValSelector.cbxValueHelp.Text = "fr"
 
             Assert.Equal("France", lView.LowValueSelections(0).ValueLowText)
+
+            PickInValueHelp(lView.pCtrlLowValSelector, "BE")
+            Assert.Equal("BE", lView.pCtrlLowValSelector.cbxValueHelp.Text)
+            Assert.Equal("Belgium", lView.LowValueSelections(0).ValueLowText)
         Finally
             lTool.FindForm().Close()
         End Try
