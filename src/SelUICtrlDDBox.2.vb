@@ -192,6 +192,7 @@ Partial Public Class SelUICtrlDDBox
         End If
     End Function
 
+
     ''' <summary>
     ''' Handles the event 'DropDown'
     ''' Description: It calls the OnDropDown method and shows an information message if that fails
@@ -220,6 +221,7 @@ Partial Public Class SelUICtrlDDBox
 
 #End Region
 
+
 #Region "Handling Event Lostfocus"
 
     Private Sub cbxValueHelp_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbxValueHelp.LostFocus
@@ -244,6 +246,7 @@ Partial Public Class SelUICtrlDDBox
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub edtValueString_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles edtValueString.LostFocus
+
 
         ' Flush out any pre-existing selections in the variable to ascertain a clean start.
         ' In case of empty strings, this code remove any lingering selections when the text field is now empty.
@@ -380,7 +383,9 @@ Partial Public Class SelUICtrlDDBox
         Me.hlpSelDDControl.SetHelpNavigator(Me, HelpNavigator.Index)
     End Sub
 
+
 #End Region
+
 
 #Region "Internal Methods For DropDown"
 
@@ -449,6 +454,7 @@ Partial Public Class SelUICtrlDDBox
 
 #Region "Internal method to Pop the Value SetValues in case of both Designer and Analyzer scenarios and Dropdown style"
 
+
     ''' <summary>
     ''' Adds all the values if 
     ''' the selected value is a value set otherwise do nothing. 
@@ -497,9 +503,11 @@ Partial Public Class SelUICtrlDDBox
 
 #Region "Internal Methods to Pop All the Values,Variables and Histroy"
 
+
     Private Sub FillAllValues()
         If Not CType(pContext.SelectionObject, ISelAttribute).AllowValues Then Exit Sub
         Dim oldData As ISelGetMetaData
+
 
         If Me.pContext.ValueSource.SupportsValues = SELTSupport.NotSupported Then
             Exit Sub
@@ -709,6 +717,7 @@ DDPreSelectionDone:
 
     End Sub
 
+
     Private Sub FillDropDownEntries(ByVal iValues As ISelSelectionValues, Optional ByVal iHierarchy As ISelHierarchy = Nothing)
         Dim i As Integer = 0
 
@@ -717,6 +726,7 @@ DDPreSelectionDone:
         Dim stemp As String
         Dim oSelectedValue As ISelSelectionValue
         Me.cbxValueHelp.Items.Clear()
+
 
         ' At most cMAX_HISTORY_COUNT values are listed; with fewer, all are listed. Unlike the
         ' other overloads, the previous selection is not restored here.
@@ -752,6 +762,7 @@ DDPreSelectionDone:
         Dim oValue As ISelFullSelectedValue
         Dim sSelectedKey As String
 
+
         'Get existing selected variable key
         sSelectedKey = Me.GetSelectedItemKey()
 
@@ -786,11 +797,13 @@ DDPreSelectionDone:
 
 #Region "Internal Methods To Fetch the Values from Context into UI"
 
+
     ''' <summary>
     ''' A Nothing context can occur when the parent failed to build one. Existing values are then
     ''' cleared, and the visible controls are left as they are.
     ''' </summary>
     Private Sub OnContextChanged()
+
 
         If Me.pContext Is Nothing Then
             'In this case there can be many due to excecptions
@@ -888,6 +901,7 @@ DDPreSelectionDone:
 
     Private Sub CopySelections(ByVal iFromSel As ISelFullSelectedValues, ByRef iToSel As ISelFullSelectedValues)
 
+
         If Not iFromSel Is Nothing AndAlso iFromSel.Count > 0 Then
             If iToSel Is Nothing Then
                 iToSel = New SelSelectedValues("dummy")
@@ -905,6 +919,7 @@ DDPreSelectionDone:
     End Sub
 
 #End Region
+
 
 #Region "Editing the Selections at runtime"
 
@@ -1039,6 +1054,7 @@ DDPreSelectionDone:
                             pContext.SelectionObject.DataType = "CHAR")) Then
                             SELErrorHandler.ShowWarning(swarningstring, "", "")
 
+
                             For Each oSelectedValue In oErrorValues
 
                                 pValues.Add(oSelectedValue)
@@ -1109,6 +1125,7 @@ DDPreSelectionDone:
 
         'Variable for the output error text
         Dim sOuputErrTxt As String
+
 
         'Produces an UI Selector instance of type SelSelectorUI.
         oSelectionDialog = New SelUIDialog
@@ -1196,6 +1213,7 @@ DDPreSelectionDone:
             ' selection.
             InvokeSelector = Me.pValues
         End If
+
 
     End Function
 
@@ -1297,6 +1315,7 @@ DDPreSelectionDone:
                 SELTExecutionMode.Default, Nothing))
 
     End Sub
+
 
     ''' <summary>
     ''' An editable control with external input is always DropDown. With no context, or when the

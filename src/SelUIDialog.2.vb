@@ -187,6 +187,7 @@ Partial Public Class SelUIDialog
             End If
         End If
 
+
         ' RFC: make sure that for single actual selectios in the dialog form only a single choice
         'box is displayed. hope that this case can be determined at this point...
         If cContext.Selections IsNot Nothing AndAlso cContext.Selections.Count > 0 Then
@@ -295,6 +296,7 @@ Partial Public Class SelUIDialog
             RemoveHandler System.Windows.Forms.Application.ThreadException, AddressOf OnGuiUnhandledException
 
         End Try
+
 
         Return lDialogResult
     End Function

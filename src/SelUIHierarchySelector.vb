@@ -29,6 +29,7 @@ Partial Public Class SelUIHierarchySelector
         Return Result
     End Function
 
+
 #End Region
 
     Private Sub ChangeContext(ByVal cContext As ISelContext)
