@@ -541,7 +541,7 @@ Friend Class SelUICtrlTableView
 
     Private Sub lvTableView_ColumnClick(ByVal iSender As System.Object, ByVal iEvents As System.Windows.Forms.ColumnClickEventArgs) Handles lvTableView.ColumnClick
 
-        ' The comparer is attached on the first click only: Mono's ListView sorts on every add
+        ' The comparer is attached at every column click, not before: Mono's ListView sorts on every add
         ' with an unstable sort, and a comparer that returns 0 would scramble the loaded order.
         lvTableView.ListViewItemSorter = pSortComparer
         ' set sort column for comparer
