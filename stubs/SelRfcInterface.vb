@@ -63,7 +63,6 @@ Namespace com.sap.bi.et.selector.api
             lInfoObject.TechName = lElement.@name
             lInfoObject.Text = Field(lElement, "text")
             lInfoObject.DataType = Field(lElement, "dataType")
-            lInfoObject.Length = CInt(Field(lElement, "length", "0"))
             lInfoObject.Options = Words(lElement, "allow")
             lInfoObject.TextTypes = Words(lElement, "texts")
             lInfoObject.Presentation = Field(lElement, "presentation")
@@ -157,7 +156,7 @@ Namespace com.sap.bi.et.selector.api
                     For Each lValue As SelRfcValue In ReadMasterData(iInfoObject, False)
                         lTexts(lValue.Key) = lValue
                     Next
-                    AddChildNodes(lElement, "", 1, iInfoObject, lTexts, lNodes)
+                    AddChildNodes(lElement, "", iInfoObject, lTexts, lNodes)
                     Exit For
                 End If
             Next
@@ -338,8 +337,8 @@ Namespace com.sap.bi.et.selector.api
         ''' Adds the child nodes and leaves of iParent, each followed by its own subtree; ids count
         ''' up from 1 in that order.
         ''' </summary>
-        Private Shared Sub AddChildNodes(ByVal iParent As XElement, ByVal iParentId As String, ByVal iLevel As Integer, _
-                                         ByVal iInfoObject As String, ByVal iTexts As Dictionary(Of String, SelRfcValue), _
+        Private Shared Sub AddChildNodes(ByVal iParent As XElement, ByVal iParentId As String, ByVal iInfoObject As String, _
+                                         ByVal iTexts As Dictionary(Of String, SelRfcValue), _
                                          ByVal cNodes As List(Of SelRfcHierNode))
             For Each lElement As XElement In iParent.<node>
                 Dim lNode As New SelRfcHierNode
@@ -352,7 +351,7 @@ Namespace com.sap.bi.et.selector.api
                 lNode.LongText = lNode.ShortText
                 lNode.HasChildren = lElement.Element("node") IsNot Nothing OrElse Field(lElement, "leaves") <> ""
                 cNodes.Add(lNode)
-                AddChildNodes(lElement, lNode.NodeId, iLevel + 1, iInfoObject, iTexts, cNodes)
+                AddChildNodes(lElement, lNode.NodeId, iInfoObject, iTexts, cNodes)
             Next
             For Each lKey As String In Words(iParent, "leaves")
                 Dim lLeaf As New SelRfcHierNode
@@ -475,7 +474,6 @@ Namespace com.sap.bi.et.selector.api
         Public Text As String
         ''' <summary>CHAR, NUMC or DATS (a date).</summary>
         Public DataType As String
-        Public Length As Integer
         ''' <summary>
         ''' What the server offers for the characteristic: DirectInput, LowerCase, VariableOffset,
         ''' Hierarchies, HierarchyVariables, OnlyHierarchies, TempHierJoin.

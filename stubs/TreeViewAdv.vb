@@ -879,9 +879,7 @@ Namespace Syncfusion.Windows.Forms.Tools
 
         Public Event BeforeSelect(ByVal sender As Object, ByVal args As TreeViewAdvCancelableSelectionEventArgs)
         Public Event AfterSelect As EventHandler
-        Public Event BeforeExpand(ByVal sender As Object, ByVal e As TreeViewAdvNodeEventArgs)
         Public Event AfterExpand(ByVal sender As Object, ByVal e As TreeViewAdvNodeEventArgs)
-        Public Event AfterCollapse(ByVal sender As Object, ByVal e As TreeViewAdvNodeEventArgs)
         Public Event ItemDrag As ItemDragEventHandler
         Public Event VerticalScroll As ScrollEventHandler
 
@@ -1223,16 +1221,11 @@ Namespace Syncfusion.Windows.Forms.Tools
             RaiseEvent AfterSelect(Me, e)
         End Sub
 
-        Protected Overridable Sub OnBeforeExpand(ByVal e As TreeViewAdvNodeEventArgs)
-            RaiseEvent BeforeExpand(Me, e)
-        End Sub
-
         Protected Overridable Sub OnAfterExpand(ByVal e As TreeViewAdvNodeEventArgs)
             RaiseEvent AfterExpand(Me, e)
         End Sub
 
         Protected Overridable Sub OnAfterCollapse(ByVal e As TreeViewAdvNodeEventArgs)
-            RaiseEvent AfterCollapse(Me, e)
         End Sub
 
         Protected Overridable Sub OnItemDrag(ByVal e As ItemDragEventArgs)
@@ -1373,7 +1366,6 @@ Namespace Syncfusion.Windows.Forms.Tools
 
         Friend Sub ExpandNode(ByVal pNode As TreeNodeAdv)
             Dim lArgs As New TreeViewAdvNodeEventArgs(pNode)
-            OnBeforeExpand(lArgs)
             pNode.SetExpanded(True)
             OnNodesChanged(True)
             OnAfterExpand(lArgs)
