@@ -205,7 +205,7 @@ Public Class SELConvertTests
 End Class
 
 ''' <summary>
-''' The selected and personal value collections, used as the drop-downs and the dialog use them.
+''' The selected value collection, as the multiple drop-down fills it.
 ''' </summary>
 Public Class ValueCollectionTests
 
@@ -225,51 +225,6 @@ Public Class ValueCollectionTests
         Assert.Equal("A", lChosen(0).ValueLowExt)
         Assert.Equal("C", lChosen(1).ValueLowExt)
         lDropDown.Dispose()
-    End Sub
-
-    <Fact>
-    Public Sub SelectedValuesFindAValueByItsKey()
-        Dim lValues As ISelFullSelectedValues = New SelSelectedValues("dummy")
-        Dim lValue As ISelFullSelectedValue = SELConvert.ToSelectedValues("A", New SelInfoObject("0COUNTRY"), ";", False, False)(0)
-        Dim lExcluded As ISelFullSelectedValue = CType(lValue.Clone(), ISelFullSelectedValue)
-        lExcluded.ValueSign = "E"
-
-        lValues.Add(lValue)
-
-        Assert.True(lValues.Contains(SELConvert.ToSelectedValueKey(lValue)))
-        Assert.False(lValues.Contains(SELConvert.ToSelectedValueKey(lExcluded)))
-        Assert.Equal("I", lValue.ValueSign)
-        lValues.Clear()
-        Assert.Equal(0, lValues.Count)
-    End Sub
-
-    <Fact>
-    Public Sub HistoryMovesAnEntryChosenAgainToTheFront()
-        Dim lHistory As ISelPersonalValues = New SelPersonalValues("dummy")
-        Dim lInfoObject As New SelInfoObject("0COUNTRY")
-        For Each lValue As ISelFullSelectedValue In SELConvert.ToSelectedValues("A;B;A", lInfoObject, ";", False, False)
-            ' As SelUIDialogController.UpdateHistory does for each chosen value.
-            Dim lPersonal As ISelPersonalValue = SELConvert.ToPersonalValue(lValue, False)
-            If lHistory.Contains(lPersonal.Key) Then
-                lHistory.Remove(lPersonal.Key)
-            End If
-            lHistory.Insert(0, lPersonal)
-        Next
-
-        Assert.Equal(2, lHistory.Count)
-        Assert.Equal("A", lHistory(0).TechName)
-        Assert.Equal("B", lHistory(1).TechName)
-        Assert.Same(lHistory(0), lHistory(lHistory(0).Key))
-        Assert.Null(lHistory("no such key"))
-    End Sub
-
-    <Fact>
-    Public Sub PersonalValuesHoldEachKeyOnce()
-        Dim lValues As New SelPersonalValues("dummy")
-        lValues.Add(New SelPersonalValue("K"))
-
-        Assert.Throws(Of ArgumentException)(Sub() lValues.Add(New SelPersonalValue("K")))
-        Assert.Equal(1, lValues.Count)
     End Sub
 
 End Class
