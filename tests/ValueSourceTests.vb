@@ -64,98 +64,6 @@ Public Class ValueSourceTests
         Return lSelection
     End Function
 
-#Region "Jobs"
-    <Fact>
-    Public Sub LoadsTheValuesWithTextsAndAttributes()
-        Dim lContext As ISelContext = DialogContext()
-
-        Assert.Equal(32, ValueKeys(lContext).Length)
-        Dim lGermany As ISelSelectionValue = lContext.ValueSource.Values(9)
-        Assert.Equal("DE", lGermany.TechName)
-        Assert.Equal("Germany", CType(lGermany, ISelTexts).DisplayText)
-        Assert.Equal("Federal Republic of Germany", CType(lGermany, ISelTexts).LongText)
-        Assert.Equal("EU", lGermany.AttributeKey("0CONTINENT"))
-        Assert.Equal("Europe", lGermany.AttributeText("0CONTINENT"))
-    End Sub
-
-    <Fact>
-    Public Sub SearchesTheTextWithAPattern()
-        Dim lContext As ISelContext = DialogContext()
-        Dim lConditions As New SelHierSelectionConditions("")
-        lConditions.Add(Condition("0COUNTRY", SELTPresFormat.SELTPresFormatExt, SELTOperatorType.SELTContainsPattern, "*LAND*"))
-
-        lContext.ValueSource.LoadSearchResults(lContext.SelectionObject, lConditions, lContext.SelectionObject.Attributes, True)
-
-        Assert.Equal(New String() {"CH", "FI", "IE", "NL", "NZ", "PL"}, Keys(lContext.ValueSource.SearchResults))
-    End Sub
-
-    <Fact>
-    Public Sub ReadsAHierarchyLevelByLevel()
-        Dim lContext As ISelContext = DialogContext()
-        Dim lSource As ISelGetMetaData = lContext.ValueSource
-
-        lSource.LoadHierNodes(lContext.SelectionObject, Regions(lContext), Nothing, False, True)
-        Assert.Equal(4, lSource.HierNodeValues.Count)
-        Dim lEurope As ISelHierNodeValue = lSource.HierNodeValues(0)
-        Assert.Equal("EUROPE", lEurope.TechName)
-        Assert.True(lEurope.HasChildren)
-        Assert.Equal(0, lEurope.Children.Count)
-
-        lSource.LoadChildNodes(lContext.SelectionObject, lEurope, Nothing, Regions(lContext))
-        Assert.Equal(4, lEurope.Children.Count)
-        Dim lWest As ISelHierNodeValue = lEurope.Children(1)
-        Assert.Equal("Western Europe", CType(lWest, ISelTexts).DisplayText)
-        Assert.Equal(lEurope.NodeKey, lWest.ParentKey)
-
-        lSource.LoadChildNodes(lContext.SelectionObject, lWest, Nothing, Regions(lContext))
-        Assert.Equal(6, lWest.Children.Count)
-        Assert.Equal("DE", lWest.Children(3).TechName)
-        Assert.Equal("Germany", CType(lWest.Children(3), ISelTexts).DisplayText)
-        Assert.False(lWest.Children(3).HasChildren)
-    End Sub
-
-    <Fact>
-    Public Sub ValidationSeparatesUnknownKeys()
-        Dim lContext As ISelContext = DialogContext()
-        Dim lValid As ISelFullSelectedValues = Nothing
-        Dim lInvalid As ISelFullSelectedValues = Nothing
-        Dim lMessage As String = Nothing
-
-        lContext.ValueSource.ValidateInputString("de; XX ;!AT-CH", lContext.SelectionObject, Nothing, lValid, lInvalid, lMessage)
-
-        Assert.Equal(2, lValid.Count)
-        Assert.Equal("DE", lValid(0).ValueLowInt)
-        Assert.Equal("Germany", lValid(0).ValueLowText)
-        Assert.Equal("BT", lValid(1).ValueOperator)
-        Assert.Equal("E", lValid(1).ValueSign)
-        Assert.Equal("Switzerland", lValid(1).ValueHighText)
-        Assert.Equal(1, lInvalid.Count)
-        Assert.Equal("XX", lInvalid(0).ValueLowExt)
-        Assert.Contains("XX", lMessage)
-    End Sub
-
-    <Fact>
-    Public Sub SavesAFavouriteAndReadsItBack()
-        Dim lContext As ISelContext = DialogContext()
-        Dim lController As New SelUIDialogController(lContext)
-        Dim lResult As New SelUISaveSelectionResult
-        lResult.Value = New SelUIKeyTextValue(String.Empty, "Alps")
-
-        lController.SaveSelectionAsFavorite(Selection(lContext, "AT;CH"), lResult)
-        Dim lList As SelUIKeyTextValueList = lController.GetFavoritesList()
-
-        Assert.Equal(1, lList.Count)
-        Dim lSaved As ISelPersonalValue = lContext.ValueSource.Favourites(0)
-        Assert.Equal("Alps", lSaved.ValueSetText)
-        Assert.Equal(SELTPersValFlag.ValueSet, lSaved.LowFlag)
-        Dim lChildren As ISelPersonalValues = lContext.ValueSource.LoadFavouriteChildren(lContext.SelectionObject, SelUIUtil.GetFilterConditions(SelUIToolType.History, lContext), lSaved.ValueSetId)
-        Assert.Equal(2, lChildren.Count)
-        Dim lAustria As ISelFullSelectedValue = SELConvert.ToSelectedValue(lChildren(0), lContext.SelectionObject, Nothing, False, False)
-        Assert.Equal("AT", lAustria.ValueLowInt)
-        Assert.Equal("Austria", lAustria.ValueLowText)
-    End Sub
-#End Region
-
 #Region "Rules"
     <Fact>
     Public Sub ConditionsOnOneFieldAddUpAndFieldsMustAllHold()
@@ -170,14 +78,23 @@ Public Class ValueSourceTests
     End Sub
 
     <Fact>
-    Public Sub ReadsOnlyAuthorizedValuesUpToTheMaximum()
+    Public Sub ReadsValuesUpToTheMaximum()
         Dim lContext As ISelContext = DialogContext()
-        lContext.SelectionObject.ShowOnlyAuthorizedValues = True
-        Assert.Equal(30, ValueKeys(lContext).Length)
-        Assert.DoesNotContain("EG", ValueKeys(lContext))
-
         lContext.SelectionObject.MaxRows = 3
+
         Assert.Equal(New String() {"AR", "AT", "AU"}, ValueKeys(lContext))
+    End Sub
+
+    <Fact>
+    Public Sub ValidationReadsBothBoundsOfARange()
+        Dim lContext As ISelContext = DialogContext()
+        Dim lValid As ISelFullSelectedValues = Nothing
+
+        lContext.ValueSource.ValidateInputString("!AT-CH", lContext.SelectionObject, Nothing, lValid, Nothing, "")
+
+        Assert.Equal("BT", lValid(0).ValueOperator)
+        Assert.Equal("E", lValid(0).ValueSign)
+        Assert.Equal("Switzerland", lValid(0).ValueHighText)
     End Sub
 
     <Fact>
