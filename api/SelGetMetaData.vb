@@ -395,7 +395,7 @@ Public Class SelGetMetaData
             End If
         End If
 
-        For Each lVariableRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables(Nothing))
+        For Each lVariableRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables())
             If lInfoObjects.Contains(lVariableRow.InfoObject) Then
                 lVariables.Add(ToVariable(lVariableRow))
             End If
@@ -410,7 +410,7 @@ Public Class SelGetMetaData
     ''' </summary>
     Public Sub GetValuesForVariables(ByVal iInfoObject As ISelInfoObject, ByVal iVariables As ISelVariables, ByRef cValues As ISelFullSelectedValues) Implements ISelGetMetaData.GetValuesForVariables
         Dim lRows As New Dictionary(Of String, SelRfcVariable)
-        For Each lRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables(Nothing))
+        For Each lRow As SelRfcVariable In Cached("Variables", Function() mRfc.ReadVariables())
             lRows(lRow.TechName) = lRow
         Next
 

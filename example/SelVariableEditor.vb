@@ -120,7 +120,7 @@ Public Class SelVariableEditor
 #End Region
 
     Private Function FindVariable(ByVal iTechName As String) As SelRfcVariable
-        Return mRfc.ReadVariables(Nothing).Find(Function(iVariable As SelRfcVariable) iVariable.TechName = iTechName)
+        Return mRfc.ReadVariables().Find(Function(iVariable As SelRfcVariable) iVariable.TechName = iTechName)
     End Function
 
 End Class

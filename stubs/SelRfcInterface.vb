@@ -164,12 +164,11 @@ Namespace com.sap.bi.et.selector.api
         End Function
 
         ''' <summary>
-        ''' The variables for the info object (all variables for Nothing), with their values.
+        ''' All the server's variables, with their values.
         ''' </summary>
-        Public Function ReadVariables(ByVal iInfoObject As String) As List(Of SelRfcVariable)
+        Public Function ReadVariables() As List(Of SelRfcVariable)
             Dim lVariables As New List(Of SelRfcVariable)
             For Each lElement As XElement In Data.<variable>
-                If iInfoObject IsNot Nothing AndAlso lElement.@infoObject <> iInfoObject Then Continue For
                 Dim lVariable As New SelRfcVariable
                 lVariable.TechName = lElement.@name
                 lVariable.Text = Field(lElement, "text")
