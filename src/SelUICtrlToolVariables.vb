@@ -176,7 +176,7 @@ Partial Friend Class SelUICtrlToolVariables
 		End If
 		'Hier Sel Default
 		If cmbVariableType.Items.Count > 0 Then
-			If Not Controller.Context.SelectionObject.PresentationHierarchy Is Nothing Then
+			If Not Controller.Context.SelectionObject.PresentationHierarchy Is Nothing AndAlso cmbVariableType.Items.Count > 1 Then
 				' Index 1 is the second type added, following the order of
 				' AllowedVariableTypes. Index 0 is the first.
 				cmbVariableType.SelectedIndex = 1
