@@ -81,10 +81,14 @@ Friend Class SelUIToolPersonalSelectionController
         If Not pSelectedNodes Is Nothing AndAlso pSelectedNodes.Count <> 0 Then
             For Each lNode As ISelUITreeNode In pSelectedNodes
                 lStyle = CType(CType(lNode.Tag, SelUISelectionItem).Tag, ISelPersonalValue)
-                ' Only a removal from History counts as a view change. Dropping a key from
+                ' Only a removal from History or HierHistory counts as a view change. Dropping a key from
                 ' mUsedValueSets alone raises no event.
-                If mContext.ValueSource.History.Contains(lStyle.Key) Then
+                If mContext.ValueSource.History IsNot Nothing AndAlso mContext.ValueSource.History.Contains(lStyle.Key) Then
                     mContext.ValueSource.History.Remove(lStyle.Key)
+                    lViewChanged = True
+                End If
+                If mContext.ValueSource.HierHistory IsNot Nothing AndAlso mContext.ValueSource.HierHistory.Contains(lStyle.Key) Then
+                    mContext.ValueSource.HierHistory.Remove(lStyle.Key)
                     lViewChanged = True
                 End If
                 If mUsedValueSets.Contains(lStyle.Key) Then
