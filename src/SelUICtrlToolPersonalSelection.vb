@@ -15,6 +15,7 @@ Friend Class SelUICtrlToolPersonalSelection
     Private pParentNodeId As String = String.Empty
     Private pInitialLoad As Boolean
     Private pUpdateInQueue As Boolean = False
+    Private pNoValuesInQueue As Boolean = False
 
     Private Delegate Sub delDisplayPersonalSelection()
 
@@ -149,7 +150,12 @@ Friend Class SelUICtrlToolPersonalSelection
     ''' <param name="pDataType">Divers Informaitonen im Enum SelUIToolType</param>
     ''' <remarks></remarks>
     Private Sub mController_NoPersonalValuesLoaded(ByVal pDataType As SelUIToolType)
-        Me.Invoke(New EventHandler(AddressOf OnNoPersonalValuesLoaded))
+        ' As with the nodes, a report before the handle exists waits for the HandleCreated handler.
+        If Me.IsHandleCreated Then
+            Me.Invoke(New EventHandler(AddressOf OnNoPersonalValuesLoaded))
+        Else
+            pNoValuesInQueue = True
+        End If
     End Sub
 
     Private Sub mView_SelectedNodesChanged() Handles mView.SelectedNodesChanged
@@ -282,12 +288,17 @@ Friend Class SelUICtrlToolPersonalSelection
     ''' <summary>
     ''' Nodes that arrived before the window handle existed are shown here. Only the last set stored
     ''' in pNodes is shown, because each load overwrites it.
+    ''' A report of no personal values that came before the handle is handled here too.
     ''' </summary>
     Private Sub SelUICtrlToolPersonalSelection_HandleCreated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.HandleCreated
         Threading.Thread.Sleep(1000)
         If pUpdateInQueue Then
             DisplayPersonalSelection()
             pUpdateInQueue = False
+        End If
+        If pNoValuesInQueue Then
+            pNoValuesInQueue = False
+            OnNoPersonalValuesLoaded(Me, EventArgs.Empty)
         End If
     End Sub
 
