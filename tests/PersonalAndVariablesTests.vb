@@ -192,6 +192,18 @@ Public Class PersonalAndVariablesTests
         Assert.Equal(SELTLowHighFlag.Variable, lResult(0).LowFlag)
         Assert.Equal("ZCOUNTRY_MV", lResult(0).ValueLowExt)
     End Sub
+
+    <Fact>
+    Public Sub PresentationHierarchyWithOneTypeKeepsTheFirstType()
+        Dim lContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
+        For Each lHierarchy As ISelHierarchy In lContext.SelectionObject.Hierarchies
+            CType(lContext.SelectionObject, SelInfoObject).PresentationHierarchy = lHierarchy
+        Next
+
+        Dim lTool As SelUICtrlToolVariables = VariablesTool(lContext)
+
+        Assert.Equal(0, lTool.cmbVariableType.SelectedIndex)
+    End Sub
 #End Region
 
 #Region "Favourites and history"
@@ -277,6 +289,42 @@ Public Class PersonalAndVariablesTests
         Loop
 
         Assert.Equal(SelUIToolType.SingleValues, lNext)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyHistoryReportedBeforeTheHandleExistsHandsOverOnceItDoes()
+        Dim lContext As ISelContext = HostContext("0CALDAY", SELTVariableType.SELTVariableTypeFlatHierarchies)
+        Dim lTool As New SelUICtrlToolPersonalSelection
+        lTool.Controller = PersonalController(lContext, SelUIToolType.History)
+        Dim lNext As SelUIToolType = SelUIToolType.History
+        AddHandler lTool.ChangeToNextTool, Sub(iType As SelUIToolType) lNext = iType
+
+        ' A date characteristic's history is read on this thread, before the tool has a handle.
+        lTool.UpdateData()
+        Dim lHandle As IntPtr = lTool.Handle
+        Application.DoEvents()
+
+        Assert.Equal(SelUIToolType.SingleValues, lNext)
+    End Sub
+
+    <Fact>
+    Public Sub DeletedHistoryEntryLeavesTheHierarchyHistory()
+        Dim lContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
+        LoadedNodes(CoreFavourites(lContext))
+        Call New SelUIDialogController(lContext).UpdateHistory(lContext.ValueSource.Favourites)
+        Dim lHierContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
+        lHierContext.SelectionObject.IsHierarchyActive = True
+        lHierContext.SelectionObject.ActiveHierarchy = New SelHierarchy("REGIONS", "000")
+        Dim lHistory As SelUIToolPersonalSelectionController = PersonalController(lHierContext, SelUIToolType.History)
+        Dim lChanged As Boolean = False
+        AddHandler lHistory.HistoryViewChanged, Sub() lChanged = True
+        Dim lEntries As SelUITreeNodes = LoadedNodes(lHistory)
+        Assert.Equal("Core", Keys(lEntries))
+
+        lHistory.DeleteHistory(lEntries)
+
+        Assert.True(lChanged)
+        Assert.Equal(0, lHierContext.ValueSource.HierHistory.Count)
     End Sub
 #End Region
 
