@@ -226,7 +226,7 @@ Friend Class SelUIFormVariableHierarchy
 						lSelValues = New SelSelectedValues("dummy")
 						lSelValue = New SelSelectedValue()
 						lSelValue.InfoObjectName = "0DATE"
-						lSelValue.LowFlag = SELTLowHighFlag.SELTLowHighFlagSingleValue
+						lSelValue.LowFlag = SELTLowHighFlag.SELTLowHighFlagVariable
 						lSelValue.ValueLowInt = lCurrentValue.HierDateTo
 						lSelValue.ValueLowExt = lCurrentValue.HierDateToExt
 						lSelValue.ValueLowText = lCurrentValue.HierDateToText
@@ -691,7 +691,7 @@ Friend Class SelUIFormVariableHierarchy
 				If Not cmbHierVersion.SelectedItem Is Nothing Then
 					Dim lSelectedVersion As String = cmbHierVersion.SelectedItem.ToString()
 					'user has selected a certain hierarchy version
-					If lSelectedVersion IsNot Nothing Or lSelectedVersion.Trim.Length = 0 Then
+					If lSelectedVersion IsNot Nothing AndAlso lSelectedVersion.Trim.Length > 0 Then
 						lValue.HierVersionFlag = SELTLowHighFlag.SELTLowHighFlagSingleValue
 						lValue.HierVersion = lSelectedVersion
 						lValue.HierVersionExt = lSelectedVersion
@@ -812,7 +812,7 @@ Friend Class SelUIFormVariableHierarchy
 	''' <summary>
 	''' Only hierarchies with versions use the version list. It is rebuilt from the merged entry
 	''' for the chosen name with duplicates skipped, then the first entry is selected, then the
-	''' previous selection is assigned again.
+	''' previous selection, if the new list holds it, is assigned again.
 	''' </summary>
 	Private Sub OnHierNameChanged()
 		Dim lComboEntry As SelComboBoxEntry
@@ -859,7 +859,7 @@ Friend Class SelUIFormVariableHierarchy
 				cmbHierVersion.SelectedIndex = 0
 			End If
 
-			cmbHierVersion.SelectedItem = lTempStoreSelection
+			If lTempStoreSelection IsNot Nothing AndAlso cmbHierVersion.Items.Contains(lTempStoreSelection) Then cmbHierVersion.SelectedItem = lTempStoreSelection
 
 		End If
 
@@ -941,14 +941,17 @@ Friend Class SelUIFormVariableHierarchy
 
 	Private Sub rdbHierDate_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbHierDate.CheckedChanged
 		OnHierDateChecked()
+		ValidateInput()
 	End Sub
 
 	Private Sub rdbTemporaryHier_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbTemporaryHier.CheckedChanged
 		OnHierTemporaryJoinChecked()
+		ValidateInput()
 	End Sub
 
 	Private Sub rdbHierDateVariable_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdbHierDateVariable.CheckedChanged
 		OnHierDateVarChecked()
+		ValidateInput()
 	End Sub
 
 	Private Sub cmbHierName_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbHierName.SelectedIndexChanged
