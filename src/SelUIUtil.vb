@@ -890,8 +890,6 @@ Public Class SelUIUtil
                         lfilter.ValueFlag = SELTPersValFlag.Value
                     End If
 
-                    lfilter.ValueFlag = SELTPersValFlag.Value
-
                     If iMultiplicity = SELTMultiplicity.Single Then
                         lfilter.ParameterSelection = SELTParameterSelection.SVAR
 
@@ -2040,6 +2038,7 @@ Public Class SelUIUtil
             If lMainKey IsNot Nothing AndAlso lMainKey.GetValue(iFlag) IsNot Nothing Then
                 lReturnValue = lMainKey.GetValue(iFlag).ToString()
             End If
+            If lMainKey IsNot Nothing Then lMainKey.Close()
 
         Catch lSecEx As Security.SecurityException
             System.Diagnostics.Trace.WriteLine("BExUtil.GetRegistryValue: System.Security.SecurityException" + lSecEx.Message)
