@@ -375,6 +375,22 @@ Public Class ValueToolsTests
             lTool.FindForm().Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ExistingIntervalFillsBothRangeBoxesAndBetween()
+        Dim lTool As SelUICtrlToolRanges = Nothing
+        Dim lContext As ISelContext = DialogContext("0COUNTRY", "BE - FR")
+        ' This mode offers equals too.
+        lContext.ExecutionMode = SELTExecutionMode.SELCExecutionModeByPassCache
+        Dim lView As SelUICtrlRangeView = RangeView(lContext, lTool)
+        Try
+            Assert.Equal(SELTOperatorType.BT, lView.CurrentOperator.OperatorType)
+            Assert.True(lView.pCtrlHighValSelector.Visible)
+            Assert.Equal("France", lView.HighValueSelections(0).ValueLowText)
+        Finally
+            lTool.FindForm().Close()
+        End Try
+    End Sub
 #End Region
 
 End Class
