@@ -299,6 +299,8 @@ Friend Class SelUICtrlTreeView
     End Function
 
     Private Sub SetNodeDisplayText(ByVal pNode As TreeNodeAdv, ByVal pRecursive As Boolean)
+        ' Placeholders (loading, no values) keep their own text.
+        If pNode.Tag Is mDummyNode Then Exit Sub
         Dim selnode As SelUITreeNode = CType(pNode.Tag, SelUITreeNode)
         pNode.Text = SelUIGlobal.DisplayText(selnode.Value.Key, selnode.Value.Text, Me.mDisplayMode, False)
 

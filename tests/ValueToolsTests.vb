@@ -201,6 +201,19 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub DisplayModeChangeKeepsTheTextOfNodesStillLoading()
+        Dim lTool As SelUICtrlToolSingleValues = SingleValuesTool(DialogContext("0COUNTRY"))
+        lTool.Controller.CurrentHierarchy = Hierarchy(lTool.Controller, "REGIONS", "99991231")
+        Dim lTree As SelUICtrlTreeView = CType(lTool.pnlViewContainer.Controls(0), SelUICtrlTreeView)
+        Assert.True(Until(Function() lTree.mValueTree.Nodes.Count = 4))
+
+        lTool.DisplayMode = SelUIDisplayMode.KeyText
+
+        Assert.Equal("[AMERICAS] Americas", lTree.mValueTree.Nodes(1).Text)
+        Assert.Equal(SELTexts.LoadingValues, lTree.mValueTree.Nodes(1).Nodes(0).Text)
+    End Sub
+
+    <Fact>
     Public Sub SearchShowsTheValuesWhoseTextMatchesThePattern()
         Dim lTool As SelUICtrlToolSingleValues = SingleValuesTool(DialogContext("0COUNTRY"))
         lTool.Controller.SearchIsActive = True
