@@ -273,22 +273,19 @@ Friend Class SelUIToolSingleValuesController
                                         ByRef eErrorValues As ISelFullSelectedValues
                                         ) As ISelFullSelectedValues
 
-        ' The chosen source is written back into Context.ValueSource, so later reads through
-        ' Context use it too, not only this validation.
-        If pValueSource.SupportsValidations = SELTSupport.SELTUseThirdParSup Then
-            Context.ValueSource = pValueSource
-        Else
-            Context.ValueSource = SelUIUtil.DefaultValueSource
+        ' A source without validations has the default source validate; Context keeps its own.
+        If pValueSource.SupportsValidations <> SELTSupport.SELTUseThirdParSup Then
+            pValueSource = SelUIUtil.DefaultValueSource
         End If
 
         Dim lWarningText As String
         Dim lValidValues As ISelFullSelectedValues
-        Context.ValueSource.ValidateInputString(pDirectInputString, Context.SelectionObject, Context.SelectionObject.ActiveHierarchy, lValidValues, eErrorValues, lWarningText)
+        pValueSource.ValidateInputString(pDirectInputString, Context.SelectionObject, Context.SelectionObject.ActiveHierarchy, lValidValues, eErrorValues, lWarningText)
         Dim lInvalidText As String = GetWarningString(eErrorValues)
         If lInvalidText = "" Then
             ' A single-value field keeps only the first valid value, even if the input string
             ' produced several.
-            If Context.SelectionObject.ValueMultiplicity = SELTMultiplicity.SELTSingle Then
+            If Context.SelectionObject.ValueMultiplicity = SELTMultiplicity.SELTSingle AndAlso lValidValues.Count > 0 Then
                 Dim value As ISelFullSelectedValue = lValidValues(0)
                 lValidValues.Clear()
                 lValidValues.Add(value)

@@ -272,6 +272,49 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub DirectInputOfOnlyASeparatorOnASingleValueFieldGivesNoValue()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Single
+        Dim lTool As SelUICtrlToolSingleValues = SingleValuesTool(lContext)
+        lTool.edtDirectInput.Text = ";"
+
+        Dim lErrors As ISelFullSelectedValues = New SelSelectedValues("dummy")
+        Dim lSelection As SelUISelection = lTool.GetCurrentSelection(lErrors)
+
+        Assert.Empty(Tags(lSelection))
+        Assert.Equal(0, lErrors.Count)
+    End Sub
+
+    ''' <summary>A host's value source that validates nothing itself.</summary>
+    Private Class NoValidationsSource
+        Inherits SelGetMetaData
+        Implements ISelGetMetaData
+
+        Public Sub New()
+            MyBase.New(New SelRfcInterface)
+        End Sub
+
+        Public Shadows ReadOnly Property SupportsValidations() As SELTSupport Implements ISelGetMetaData.SupportsValidations
+            Get
+                Return SELTSupport.NotSupported
+            End Get
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub DirectInputOnASourceWithoutValidationsKeepsTheToolsSource()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        Dim lSource As New NoValidationsSource
+        lContext.ValueSource = lSource
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+
+        Dim lSelection As SelUISelection = lController.GetSelectionFromDirectInput("DE", New SelSelectedValues("dummy"))
+
+        Assert.Equal("DE", Tags(lSelection).Single().ValueLowExt)
+        Assert.Same(lSource, lController.Context.ValueSource)
+    End Sub
+
+    <Fact>
     Public Sub OnlyAuthorizedValuesReadsTheValuesAgain()
         Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), DialogContext("0COUNTRY"))
         Dim lRows As SelUITableRows = Nothing
