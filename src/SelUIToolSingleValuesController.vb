@@ -585,9 +585,9 @@ Friend Class SelUIToolSingleValuesController
         End If
 
         ' An empty result still gets a list entry, so mCurrentHierarchy is never left Nothing
-        ' here.
+        ' here. The index is 0 when the hierarchies were not walked (fixed hierarchy, none allowed).
         If mHierarchies.Count > 0 Then
-            If Not Me.Context.SelectionObject.PresentationHierarchy Is Nothing Then
+            If Not Me.Context.SelectionObject.PresentationHierarchy Is Nothing AndAlso lMainHierCount > 0 Then
                 mCurrentHierarchy = mHierarchies(lMainHierCount)
             Else
                 mCurrentHierarchy = mHierarchies(1)

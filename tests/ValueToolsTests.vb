@@ -329,6 +329,17 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub PresentationHierarchyWithoutHierarchySelectionShowsTheList()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.None
+        CType(lContext.SelectionObject, SelInfoObject).PresentationHierarchy = New SelHierarchy("REGIONS", "000")
+
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+
+        Assert.True(lController.CurrentHierarchy.IsFlatList())
+    End Sub
+
+    <Fact>
     Public Sub VariableHierarchyOfAKnownHierarchyBecomesTheCurrentOne()
         Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), DialogContext("0COUNTRY"))
         lController.VariableHierarchyActive = True
