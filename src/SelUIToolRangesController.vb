@@ -58,7 +58,7 @@ Friend Class SelUIToolRangesController
                 End If
             ElseIf Characteristic.AllowLowerCase = False Then
                     '-- compare the internal values
-                    If (((lLowValue.ValueLowIntNC.ToUpper IsNot Nothing) Or (lLowValue.ValueLowIntNC.ToUpper <> "")) And (((lHighValue.ValueLowIntNC.ToUpper) IsNot Nothing) Or (lHighValue.ValueLowIntNC.ToUpper <> ""))) Then
+                    If (((lLowValue.ValueLowIntNC IsNot Nothing) AndAlso (lLowValue.ValueLowIntNC <> "")) And (((lHighValue.ValueLowIntNC) IsNot Nothing) AndAlso (lHighValue.ValueLowIntNC <> ""))) Then
                         ' The internal values are compared in upper case because this
                         ' characteristic stores no lower case. For example, "abc" and "ABC" count
                         ' as equal and are not swapped.
@@ -74,7 +74,7 @@ Friend Class SelUIToolRangesController
                     End If
                 Else
                     '-- compare the internal values
-                    If (((lLowValue.ValueLowIntNC IsNot Nothing) Or (lLowValue.ValueLowIntNC <> "")) And (((lHighValue.ValueLowIntNC) IsNot Nothing) Or (lHighValue.ValueLowIntNC <> ""))) Then
+                    If (((lLowValue.ValueLowIntNC IsNot Nothing) AndAlso (lLowValue.ValueLowIntNC <> "")) And (((lHighValue.ValueLowIntNC) IsNot Nothing) AndAlso (lHighValue.ValueLowIntNC <> ""))) Then
                         ' Case-sensitive string order applies here, so the casing the user typed
                         ' can decide whether low and high are swapped.
                         If lLowValue.ValueLowIntNC > lHighValue.ValueLowIntNC Then

@@ -430,6 +430,20 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub IntervalWhoseLowValueHasNoInternalValueIsOrderedByItsExternalValue()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        Assert.False(lContext.SelectionObject.AllowLowerCase)
+        Dim lController As New SelUIToolRangesController(New SelUITool(SelUIToolType.ValueRanges, ""), lContext)
+        Dim lLow As ISelFullSelectedValues = New SelSelectedValues("dummy")
+        lLow.Add(New SelSelectedValue With {.LowFlag = SELTLowHighFlag.Value, .ValueLowExt = "FR", .ValueLowExtNC = "FR", .ValueOperator = "EQ", .ValueSign = "I"})
+
+        Dim lInterval As ISelFullSelectedValue = Tags(lController.GetSelectionFromIntervals(lLow, Values(lContext, "BE"))).Single()
+
+        Assert.Equal("BE", lInterval.ValueLowExt)
+        Assert.Equal("FR", lInterval.ValueHighExt)
+    End Sub
+
+    <Fact>
     Public Sub ExistingComparisonFillsTheRangeBoxesAndItsOperator()
         Dim lTool As SelUICtrlToolRanges = Nothing
         Dim lView As SelUICtrlRangeView = RangeView(DialogContext("0COUNTRY", "<=FR"), lTool)
