@@ -1156,7 +1156,7 @@ Partial Friend Class SelUICtrlToolSingleValues
 			End If
 			If Not CheckOperatorAllowed(lAttribute, lSelCondition) Then
 				com.sap.bi.et.selector.api.SELErrorHandler.ShowError(com.sap.bi.et.selector.api.SELTexts.SearchConditionNotValid( _
-				 New String() {CType(lAttribute, com.sap.bi.et.selector.api.ISelTexts).DisplayText, lAttribute.TechName, [System].Enum.GetName(GetType(com.sap.bi.et.selector.api.SELTOperatorString), lSelCondition.Operator), _
+				 New String() {If(lAttribute Is Nothing, lSelCondition.ObjName, CType(lAttribute, com.sap.bi.et.selector.api.ISelTexts).DisplayText), lSelCondition.ObjName, [System].Enum.GetName(GetType(com.sap.bi.et.selector.api.SELTOperatorString), lSelCondition.Operator), _
 				  com.sap.bi.et.selector.api.SELConvert.ToScreenPresentationFormat(lSelCondition.PresentationFormat)}), "", "")
 				Return False
 			End If
