@@ -175,6 +175,10 @@ Friend MustInherit Class SelUIToolControllerBase
         ' Cancels the abort from DisposeAll so the thread ends without rethrowing.
         ' ThreadOperationFinished is then not raised.
         Threading.Thread.ResetAbort()
+      Catch ex As Exception
+        ' A failed read (e.g. a backend error) is shown, and the operation still ends.
+        api.SELErrorHandler.ShowError(ex.Message)
+        pController.OnThreadFinished()
       End Try
     End Sub
   End Class

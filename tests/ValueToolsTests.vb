@@ -314,6 +314,36 @@ Public Class ValueToolsTests
         Assert.Same(lSource, lController.Context.ValueSource)
     End Sub
 
+    ''' <summary>A host's value source whose backend fails on reading values.</summary>
+    Private Class FailingSource
+        Inherits SelGetMetaData
+
+        Public Sub New()
+            MyBase.New(New SelRfcInterface)
+        End Sub
+
+        Protected Overrides Function ReadValueRows(ByVal iInfoObjectName As String, ByVal iOnlyAuthorized As Boolean) As List(Of SelRfcValue)
+            Throw New InvalidOperationException("The backend is not reachable.")
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub BackendErrorWhileReadingValuesIsShownAndEndsTheOperation()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.ValueSource = New FailingSource
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+        Dim lFinished As Boolean = False
+        AddHandler lController.ThreadOperationFinished, Sub() lFinished = True
+
+        Dim lBoxes As List(Of String) = MessageBoxes(Sub()
+                                                         lController.UpdateData()
+                                                         Until(Function() lFinished)
+                                                     End Sub)
+
+        Assert.True(lFinished)
+        Assert.Equal(New String() {"Error"}, lBoxes.ToArray())
+    End Sub
+
     <Fact>
     Public Sub OnlyAuthorizedValuesReadsTheValuesAgain()
         Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), DialogContext("0COUNTRY"))
