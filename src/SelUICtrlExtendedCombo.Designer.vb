@@ -16,6 +16,7 @@ Partial Class SelUICtrlExtendedCombo
         '
         'SelUICtrlExtendedCombo
         '
+        Me.ResumeLayout(False)
     End Sub
 
 End Class
