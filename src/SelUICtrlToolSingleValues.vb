@@ -1002,7 +1002,7 @@ Partial Friend Class SelUICtrlToolSingleValues
 			edtVarHierDisplay.Text = ""
 		End If
 		edtVarHierDisplay.Visible = [Controller].VariableHierarchyActive
-		edtVarHierDisplay.Text = [Controller].CurrentHierarchy.Caption
+		If edtVarHierDisplay.Text = "" AndAlso [Controller].VariableHierarchyActive Then edtVarHierDisplay.Text = [Controller].CurrentHierarchy.Caption
 		btnVarHier.Visible = [Controller].VariableHierarchyActive
 		picVarHier.Visible = [Controller].VariableHierarchyActive
 		If [Controller].VariableHierarchyActive Then
