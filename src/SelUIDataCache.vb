@@ -52,7 +52,7 @@ Friend Class SelUISearchReadParams
             For Each iCondition As api.ISelHierSelectionCondition In SearchConditions
                 ' Conditions are joined in enumeration order, so the same conditions in another
                 ' order give a different key.
-                iHashKey += iCondition.Key & iCondition.ParentNodeId & ":" & iCondition.PresentationFormat & ":"
+                iHashKey += iCondition.Key & ":" & iCondition.ParentNodeId & ":" & iCondition.PresentationFormat & ":"
             Next
         End If
         ' SearchHierarchy must be set; Nothing throws here.
