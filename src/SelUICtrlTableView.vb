@@ -493,10 +493,9 @@ Friend Class SelUICtrlTableView
             End If
         End If
 
-        ' Or, not AndAlso: the A key with or without modifiers selects all, and so does
-        ' Ctrl+NumPad1. Each item that changes raises SelectedIndexChanged, so
-        ' SelectedRowsChanged may fire once per item.
-        If (iEvents.KeyCode = Keys.A Or (iEvents.KeyCode = Keys.NumPad1 AndAlso iEvents.Control)) Then
+        ' Ctrl+A selects all, and so does Ctrl+NumPad1. Each item that changes raises
+        ' SelectedIndexChanged, so SelectedRowsChanged may fire once per item.
+        If ((iEvents.KeyCode = Keys.A AndAlso iEvents.Control) Or (iEvents.KeyCode = Keys.NumPad1 AndAlso iEvents.Control)) Then
             SelectAllItems()
         End If
 

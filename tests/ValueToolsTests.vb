@@ -173,7 +173,7 @@ Public Class ValueToolsTests
         Assert.Equal("AR", ShownKeys(lTool)(0))
         CallHandler(lTable, "lvTableView_ColumnClick", lTable.lvTableView, New ColumnClickEventArgs(0))
         Assert.Equal("US", ShownKeys(lTool)(0))
-        CallHandler(lTable, "lvTableView_KeyDown", lTable.lvTableView, New KeyEventArgs(Keys.A))
+        CallHandler(lTable, "lvTableView_KeyDown", lTable.lvTableView, New KeyEventArgs(Keys.Control Or Keys.A))
         Assert.Equal(32, lTable.SelectedRows.Count)
     End Sub
 
