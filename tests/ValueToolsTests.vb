@@ -173,7 +173,7 @@ Public Class ValueToolsTests
         Assert.Equal("AR", ShownKeys(lTool)(0))
         CallHandler(lTable, "lvTableView_ColumnClick", lTable.lvTableView, New ColumnClickEventArgs(0))
         Assert.Equal("US", ShownKeys(lTool)(0))
-        CallHandler(lTable, "lvTableView_KeyDown", lTable.lvTableView, New KeyEventArgs(Keys.A))
+        CallHandler(lTable, "lvTableView_KeyDown", lTable.lvTableView, New KeyEventArgs(Keys.Control Or Keys.A))
         Assert.Equal(32, lTable.SelectedRows.Count)
     End Sub
 
@@ -198,6 +198,19 @@ Public Class ValueToolsTests
         Assert.True(CBool(lLoads(1)(1)))
         Assert.Equal(lTop(1).NodeID, lLoads(1)(2))
         Assert.Equal("EU_NORTH", CType(lLoads(1)(0), SelUITreeNodes)(1).Value.Key)
+    End Sub
+
+    <Fact>
+    Public Sub DisplayModeChangeKeepsTheTextOfNodesStillLoading()
+        Dim lTool As SelUICtrlToolSingleValues = SingleValuesTool(DialogContext("0COUNTRY"))
+        lTool.Controller.CurrentHierarchy = Hierarchy(lTool.Controller, "REGIONS", "99991231")
+        Dim lTree As SelUICtrlTreeView = CType(lTool.pnlViewContainer.Controls(0), SelUICtrlTreeView)
+        Assert.True(Until(Function() lTree.mValueTree.Nodes.Count = 4))
+
+        lTool.DisplayMode = SelUIDisplayMode.KeyText
+
+        Assert.Equal("[AMERICAS] Americas", lTree.mValueTree.Nodes(1).Text)
+        Assert.Equal(SELTexts.LoadingValues, lTree.mValueTree.Nodes(1).Nodes(0).Text)
     End Sub
 
     <Fact>
@@ -259,6 +272,79 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub DirectInputOfOnlyASeparatorOnASingleValueFieldGivesNoValue()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Single
+        Dim lTool As SelUICtrlToolSingleValues = SingleValuesTool(lContext)
+        lTool.edtDirectInput.Text = ";"
+
+        Dim lErrors As ISelFullSelectedValues = New SelSelectedValues("dummy")
+        Dim lSelection As SelUISelection = lTool.GetCurrentSelection(lErrors)
+
+        Assert.Empty(Tags(lSelection))
+        Assert.Equal(0, lErrors.Count)
+    End Sub
+
+    ''' <summary>A host's value source that validates nothing itself.</summary>
+    Private Class NoValidationsSource
+        Inherits SelGetMetaData
+        Implements ISelGetMetaData
+
+        Public Sub New()
+            MyBase.New(New SelRfcInterface)
+        End Sub
+
+        Public Shadows ReadOnly Property SupportsValidations() As SELTSupport Implements ISelGetMetaData.SupportsValidations
+            Get
+                Return SELTSupport.NotSupported
+            End Get
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub DirectInputOnASourceWithoutValidationsKeepsTheToolsSource()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        Dim lSource As New NoValidationsSource
+        lContext.ValueSource = lSource
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+
+        Dim lSelection As SelUISelection = lController.GetSelectionFromDirectInput("DE", New SelSelectedValues("dummy"))
+
+        Assert.Equal("DE", Tags(lSelection).Single().ValueLowExt)
+        Assert.Same(lSource, lController.Context.ValueSource)
+    End Sub
+
+    ''' <summary>A host's value source whose backend fails on reading values.</summary>
+    Private Class FailingSource
+        Inherits SelGetMetaData
+
+        Public Sub New()
+            MyBase.New(New SelRfcInterface)
+        End Sub
+
+        Protected Overrides Function ReadValueRows(ByVal iInfoObjectName As String, ByVal iOnlyAuthorized As Boolean) As List(Of SelRfcValue)
+            Throw New InvalidOperationException("The backend is not reachable.")
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub BackendErrorWhileReadingValuesIsShownAndEndsTheOperation()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.ValueSource = New FailingSource
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+        Dim lFinished As Boolean = False
+        AddHandler lController.ThreadOperationFinished, Sub() lFinished = True
+
+        Dim lBoxes As List(Of String) = MessageBoxes(Sub()
+                                                         lController.UpdateData()
+                                                         Until(Function() lFinished)
+                                                     End Sub)
+
+        Assert.True(lFinished)
+        Assert.Equal(New String() {"Error"}, lBoxes.ToArray())
+    End Sub
+
+    <Fact>
     Public Sub OnlyAuthorizedValuesReadsTheValuesAgain()
         Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), DialogContext("0COUNTRY"))
         Dim lRows As SelUITableRows = Nothing
@@ -270,6 +356,17 @@ Public Class ValueToolsTests
         lController.UpdateData()
 
         Assert.True(Until(Function() lRows.Count = 30))
+    End Sub
+
+    <Fact>
+    Public Sub PresentationHierarchyWithoutHierarchySelectionShowsTheList()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.None
+        CType(lContext.SelectionObject, SelInfoObject).PresentationHierarchy = New SelHierarchy("REGIONS", "000")
+
+        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
+
+        Assert.True(lController.CurrentHierarchy.IsFlatList())
     End Sub
 
     <Fact>
@@ -363,6 +460,20 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
+    Public Sub IntervalWhoseLowValueHasNoInternalValueIsOrderedByItsExternalValue()
+        Dim lContext As ISelContext = DialogContext("0COUNTRY")
+        Assert.False(lContext.SelectionObject.AllowLowerCase)
+        Dim lController As New SelUIToolRangesController(New SelUITool(SelUIToolType.ValueRanges, ""), lContext)
+        Dim lLow As ISelFullSelectedValues = New SelSelectedValues("dummy")
+        lLow.Add(New SelSelectedValue With {.LowFlag = SELTLowHighFlag.Value, .ValueLowExt = "FR", .ValueLowExtNC = "FR", .ValueOperator = "EQ", .ValueSign = "I"})
+
+        Dim lInterval As ISelFullSelectedValue = Tags(lController.GetSelectionFromIntervals(lLow, Values(lContext, "BE"))).Single()
+
+        Assert.Equal("BE", lInterval.ValueLowExt)
+        Assert.Equal("FR", lInterval.ValueHighExt)
+    End Sub
+
+    <Fact>
     Public Sub ExistingComparisonFillsTheRangeBoxesAndItsOperator()
         Dim lTool As SelUICtrlToolRanges = Nothing
         Dim lView As SelUICtrlRangeView = RangeView(DialogContext("0COUNTRY", "<=FR"), lTool)
@@ -371,6 +482,22 @@ Public Class ValueToolsTests
 
             Assert.Equal("LE", lSelection.ValueOperator)
             Assert.Equal("France", lSelection.ValueLowText)
+        Finally
+            lTool.FindForm().Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ExistingIntervalFillsBothRangeBoxesAndBetween()
+        Dim lTool As SelUICtrlToolRanges = Nothing
+        Dim lContext As ISelContext = DialogContext("0COUNTRY", "BE - FR")
+        ' This mode offers equals too.
+        lContext.ExecutionMode = SELTExecutionMode.SELCExecutionModeByPassCache
+        Dim lView As SelUICtrlRangeView = RangeView(lContext, lTool)
+        Try
+            Assert.Equal(SELTOperatorType.BT, lView.CurrentOperator.OperatorType)
+            Assert.True(lView.pCtrlHighValSelector.Visible)
+            Assert.Equal("France", lView.HighValueSelections(0).ValueLowText)
         Finally
             lTool.FindForm().Close()
         End Try
