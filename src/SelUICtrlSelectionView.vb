@@ -361,17 +361,18 @@ Friend Class SelUICtrlSelectionView
 
                         ' vSourceIndex holds the index of the node dropped below, and
                         ' vDestinationIndex that of the dragged node. Dragged at 1 and dropped
-                        ' below 4 gives Down by 4-1-1 = 2. Dragged at 4 and dropped below 1
-                        ' gives Up by 4-1 = 3. Equal indexes leave the count at 0.
+                        ' below 4 gives Down by 4-1 = 3. Dragged at 4 and dropped below 1
+                        ' gives Up by 4-1-1 = 2, so a drop below the node just before leaves
+                        ' the count at 0, as do equal indexes.
                         If vSourceIndex > vDestinationIndex Then
                             vNoOfPositions = vSourceIndex - vDestinationIndex
                             vMove = SelUIItemMove.Down
-                            vNoOfPositions -= 1
                         End If
 
                         If vDestinationIndex > vSourceIndex Then
                             vNoOfPositions = vDestinationIndex - vSourceIndex
                             vMove = SelUIItemMove.Up
+                            vNoOfPositions -= 1
                         End If
 
                         ' A count of 0 raises no event. No tree node is moved here; only
@@ -475,9 +476,8 @@ Friend Class SelUICtrlSelectionView
     '-----------------------------------------------------------------------------------------
     Private Function CanDrop(ByVal iSourceNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv, _
             ByVal iDestinationNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv) As Boolean
-        ' iSourceNode must not be Nothing whenever iDestinationNode is set, because its Parent
-        ' is read.
-        If (iDestinationNode Is Nothing OrElse iDestinationNode Is iSourceNode.Parent OrElse _
+        ' A missing source node (a drag from another tree or program) allows no drop here.
+        If (iSourceNode Is Nothing OrElse iDestinationNode Is Nothing OrElse iDestinationNode Is iSourceNode.Parent OrElse _
             iDestinationNode Is iSourceNode) Then
             Return False
         Else

@@ -284,8 +284,9 @@ Partial Public Class SelUIDialog
             AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnAppDomainUnhandledException
             AddHandler System.Windows.Forms.Application.ThreadException, AddressOf OnGuiUnhandledException
 
-            ' Without value help and without an active hierarchy the dialog is not shown and the
-            ' result is False.
+            ' A missing context is asked for first, so it can be read below. Without value help
+            ' and without an active hierarchy the dialog is not shown and the result is False.
+            RaiseContextNeeded()
             If DirectCast(Context.SelectionObject, ISelAttribute).AllowValueHelp Or Context.SelectionObject.IsHierarchyActive Then
                 lDialogResult = GetUserSelection()
             End If

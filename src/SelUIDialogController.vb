@@ -201,7 +201,7 @@ Friend Class SelUIDialogController
 
                 Dim lValue As ISelPersonalValue
 
-                For Each lItem As SelUISelectionItem In mSelection
+                For Each lItem As SelUISelectionItem In pSelection
 
                     Dim tFullValue As ISelFullSelectedValue = CType(lItem.Tag, ISelFullSelectedValue)
 
@@ -373,6 +373,7 @@ Friend Class SelUIDialogController
         If lDlg.ShowDialog = DialogResult.OK Then
             iSelValue.ShiftLow = lDlg.OffsetValue
         End If
+        lDlg.Dispose()
     End Sub
 
     Private Sub SelectHighOffSet(ByVal iSelValue As ISelFullSelectedValue)
@@ -382,6 +383,7 @@ Friend Class SelUIDialogController
             iSelValue.ShiftHigh = lDlg.OffsetValue
 
         End If
+        lDlg.Dispose()
     End Sub
     Public Function GetFavoritesList() As SelUIKeyTextValueList
         ' Favourites are reloaded from the context's value source on every call. There is no
@@ -396,7 +398,8 @@ Friend Class SelUIDialogController
         For Each lItem As ISelUISelectionItem In pSelection
             Dim ltargetSel As ISelPersonalValue = SELConvert.ToPersonalValue(CType(lItem.Tag, ISelFullSelectedValue), Me.Context.SelectionObject.IsCompoundCharacteristic)
             ' Duplicate keys within one save are kept only once, the first occurrence winning.
-            If Not lSelValues.Contains(ltargetSel.Key) Then
+            ' An item that gives no personal value is left out, as UpdateHistory does.
+            If ltargetSel IsNot Nothing AndAlso Not lSelValues.Contains(ltargetSel.Key) Then
                 lSelValues.Add(ltargetSel)
             End If
         Next
@@ -481,7 +484,9 @@ Friend Class SelUIDialogController
                     SelectCurrentTool(SELTStartMode.Selection)
                 End If
             Case SELTStartMode.Favorites
-                If mContext.SelectionObject.AllowFavourites And mAllowMultiSelection Then
+                ' CreateTools adds no favourites tool for a compound characteristic without
+                ' concatenated values, so only a tool that was added is taken.
+                If mTools.Item(SelUIToolType.Favorites) IsNot Nothing Then
                     mCurrentTool = mTools.Item(SelUIToolType.Favorites)
                 Else
                     SelectCurrentTool(SELTStartMode.Selection)

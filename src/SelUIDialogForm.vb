@@ -1203,7 +1203,7 @@ Partial Friend Class SelUIDialogForm
         Me.btnAddToSel.TabIndex = 261
         Me.btnDelFromSel.TabIndex = 262
         Me.mSelectionView.TabIndex = 270
-        Me.pnlAreaSelFooter.TabIndex = 280
+        Me.pnlAreaSelHeader.TabIndex = 265
         Me.pnlAreaSelFooter.TabIndex = 290
         Me.pnlAreaBottom.TabIndex = 300
         Me.btnOK.TabIndex = 301
@@ -1309,6 +1309,8 @@ Partial Friend Class SelUIDialogForm
         Me.btnCancel.Text = SELTexts.Cancel
         Me.btnHelp.Text = SELTexts.Help
         Me.lblSelectTool.Text = SELTexts.Show
+        ' The designer reads the label before its text is set, so the name is taken again here.
+        Me.cmbTools.AccessibleName = Me.lblSelectTool.Text
         Me.lblChangeOrder.Text = SELTexts.ChangeOrder
 
         ttDialog.SetToolTip(Me.btnOK, SELTexts.OkToolTip)
@@ -1575,7 +1577,7 @@ Partial Friend Class SelUIDialogForm
     Private Function GetDisplayModeButton(ByVal pMode As SelUIDisplayMode) As BarItem
         Select Case pMode
             Case SelUIDisplayMode.Default
-                Return tbiDisplayText
+                Return tbiDisplayDefault
             Case SelUIDisplayMode.Text
                 Return tbiDisplayText
             Case SelUIDisplayMode.Key

@@ -126,8 +126,8 @@ Partial Class SelUIFormVariableOffset
         'nudOffSetValue
         '
         Me.nudOffSetValue.Location = New System.Drawing.Point(136, 76)
-        Me.nudOffSetValue.Maximum = New Decimal(New Integer() {-727379968, 232, 0, 0})
-        Me.nudOffSetValue.Minimum = New Decimal(New Integer() {-727379968, 232, 0, -2147483648})
+        Me.nudOffSetValue.Maximum = New Decimal(New Integer() {2147483647, 0, 0, 0})
+        Me.nudOffSetValue.Minimum = New Decimal(New Integer() {-2147483648, 0, 0, -2147483648})
         Me.nudOffSetValue.Name = "nudOffSetValue"
         Me.nudOffSetValue.TabIndex = 5
         '

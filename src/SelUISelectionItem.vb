@@ -105,7 +105,8 @@ Friend Class SelUISelectionItem
   End Function
 
   Public Function Clone() As ISelUISelectionItem Implements ISelUISelectionItem.Clone
-    ' The new item refers to the same Tag object as this one.
+    ' The new item refers to the same Tag object as this one and keeps its offset flag.
     Clone = New SelUISelectionItem(pSelectionType, pKey, pText, pIsExcluded, pOperatorType, pTag)
+    Clone.HasOffset = pHasOffset
   End Function
 End Class

@@ -122,6 +122,39 @@ Public Class DialogJobsTests
         Return lKeys.ToArray()
     End Function
 
+    ''' <summary>
+    ''' Drags the selection pane's entry iKey and drops it at the bottom edge of the entry
+    ''' iBelowKey, through the pane's DragOver and DragDrop handlers while the stand-in tree
+    ''' drags its own node.
+    ''' </summary>
+    Private Sub DropBelow(ByVal iKey As String, ByVal iBelowKey As String)
+        Dim lFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim lTree As Syncfusion.Windows.Forms.Tools.TreeViewAdv = CType(Member(mForm.mSelectionView, "mTree"), Syncfusion.Windows.Forms.Tools.TreeViewAdv)
+        Dim lDragged As Syncfusion.Windows.Forms.Tools.TreeNodeAdv = Nothing
+        Dim lTarget As Syncfusion.Windows.Forms.Tools.TreeNodeAdv = Nothing
+        For Each lNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv In lTree.Nodes
+            If CType(lNode.Tag, SelUISelectionItem).Key = iKey Then lDragged = lNode
+            If CType(lNode.Tag, SelUISelectionItem).Key = iBelowKey Then lTarget = lNode
+        Next
+        SelectEntry(iKey)
+        Dim lX As Integer = lTree.ClientSize.Width \ 2
+        Dim lY As Integer = -1
+        For lRowY As Integer = 0 To lTree.ClientSize.Height - 1
+            If lTree.GetNodeAtPoint(lX, lRowY) Is lTarget Then lY = lRowY
+        Next
+        Dim lPoint As Drawing.Point = lTree.PointToScreen(New Drawing.Point(lX, lY))
+        Dim lData As New DataObject("Syncfusion.Windows.Forms.Tools.TreeNodeAdv[]", New Syncfusion.Windows.Forms.Tools.TreeNodeAdv() {lDragged})
+        Dim lArgs As New DragEventArgs(lData, 0, lPoint.X, lPoint.Y, DragDropEffects.Move, DragDropEffects.Move)
+        Dim lOwnDrag As Reflection.FieldInfo = GetType(Syncfusion.Windows.Forms.Tools.TreeViewAdv).GetField("mDraggingOwnNodes", lFlags)
+        lOwnDrag.SetValue(lTree, True)
+        Try
+            GetType(SelUICtrlSelectionView).GetMethod("mTree_DragOver", lFlags).Invoke(mForm.mSelectionView, New Object() {lTree, lArgs})
+            GetType(SelUICtrlSelectionView).GetMethod("mTree_DragDrop", lFlags).Invoke(mForm.mSelectionView, New Object() {lTree, lArgs})
+        Finally
+            lOwnDrag.SetValue(lTree, False)
+        End Try
+    End Sub
+
     Private Shared Function Entries(ByVal iValues As ISelFullSelectedValues) As String()
         Dim lEntries As New List(Of String)
         For Each lValue As ISelFullSelectedValue In iValues
@@ -181,6 +214,38 @@ Public Class DialogJobsTests
         SelectEntry("DE")
         Run("OnSelectionItemMove", SelUIItemMove.Bottom, 1)
         Assert.Equal({"FR", "IT", "DE"}, Keys())
+    End Sub
+
+    <Fact>
+    Public Sub DroppingAnEntryBelowAnotherMovesItThere()
+        Open("DE;FR;IT")
+        DropBelow("DE", "FR")
+        Assert.Equal({"FR", "DE", "IT"}, Keys())
+        ' Below the entry just before it, an entry is already where it would go.
+        DropBelow("IT", "DE")
+        Assert.Equal({"FR", "DE", "IT"}, Keys())
+        DropBelow("IT", "FR")
+        Assert.Equal({"FR", "IT", "DE"}, Keys())
+        DropBelow("FR", "DE")
+        Assert.Equal({"IT", "DE", "FR"}, Keys())
+    End Sub
+
+    <Fact>
+    Public Sub ACopyOfAnEntryWithOffsetEqualsIt()
+        Open("DE")
+        Dim lItem As ISelUISelectionItem = mForm.Controller.Selection(0)
+        lItem.HasOffset = True
+        Assert.True(lItem.Clone().IsEqual(lItem))
+    End Sub
+
+    <Fact>
+    Public Sub OffsetBeyondTheIntegerRangeIsKeptToTheRange()
+        Using lOffset As New SelUIFormVariableOffset("ZCOUNTRY_SV", "Country (single value)", 2)
+            lOffset.Show()
+            lOffset.nudOffSetValue.Text = "3000000000"
+            lOffset.btnOK.PerformClick()
+            Assert.Equal(Integer.MaxValue, lOffset.OffsetValue)
+        End Using
     End Sub
 
     <Fact>
@@ -313,6 +378,50 @@ Public Class DialogJobsTests
         lSource.LoadHistory(lObject, Nothing, True)
         Assert.Equal({"FR", "DE"}, {lSource.History(0).TechName, lSource.History(1).TechName})
         Assert.Equal(2, lSource.History.Count)
+    End Sub
+
+    <Fact>
+    Public Sub HistoryRecordsTheSelectionItIsGiven()
+        Open("DE;FR")
+        Dim lObject As ISelInfoObject = mForm.Controller.Context.SelectionObject
+        Dim lOther As New SelUISelection
+        lOther.Add(SelUIUtil.ToSelectionItem(SELConvert.ToSelectedValues("IT", lObject, ";", False, False)(0), False, False))
+        mForm.Controller.UpdateHistory(lOther)
+        Dim lSource As New SelGetMetaData(New SelRfcInterface)
+        lSource.LoadHistory(lObject, Nothing, True)
+        Assert.Equal("IT", lSource.History(0).TechName)
+    End Sub
+
+    <Fact>
+    Public Sub ShowSelectorAsksForAMissingContextFirst()
+        Dim lDialog As New SelUIDialog
+        Dim lContext As ISelContext = SELContextFactory.GetDefaultContext(SELTCaller.BExDialog, "0COUNTRY")
+        Dim lAsked As Integer = 0
+        ' Without value help the selector shows no dialog, so no modal window waits.
+        lContext.SelectionObject.AllowValueHelp = False
+        lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Multiple
+        AddHandler lDialog.ContextNeeded, Sub(iSender As Object)
+                                              lAsked += 1
+                                              lDialog.SelectorContext = lContext
+                                          End Sub
+        Assert.False(lDialog.ShowSelector())
+        Assert.Equal(1, lAsked)
+        Assert.Same(lContext, lDialog.SelectorContext)
+    End Sub
+
+    <Fact>
+    Public Sub FavouritesStartOnACompoundCharacteristicOpensAnotherTool()
+        Open("")
+        With CType(mForm.Controller.Context.SelectionObject, SelInfoObject)
+            .IsCompoundCharacteristic = True
+            .UseConcatenatedValue = False
+            .StartMode = SELTStartMode.Favorites
+        End With
+        Dim lController As New SelUIDialogController(mForm.Controller.Context)
+        Assert.Null(lController.Tools(SelUIToolType.Favorites))
+        Assert.NotNull(lController.CurrentTool)
+        mForm.Controller = lController
+        Assert.Same(lController.CurrentTool, mForm.cmbTools.SelectedItem)
     End Sub
 
     <Fact>
