@@ -459,6 +459,8 @@ Public Class SelUIFormSettingsDialog
         lsvSelectedAttributes.Items.Clear()
 
         lObjects = pContext.SelectionObject.Attributes
+        ' Without an attribute collection both lists stay empty, as InitDialogView expects.
+        If lObjects Is Nothing Then Return
         For Each lAttribute In lObjects
             lItemAll = New ListViewItem(lAttribute.DisplayText)
             lItemAll.Tag = lAttribute
@@ -565,8 +567,8 @@ Public Class SelUIFormSettingsDialog
 
         ' bug 1560970
         lEntry = New SelComboBoxEntry
-        ' BookmarkState is always the first entry, so the list is never empty even with no
-        ' allowed read modes.
+        ' BookmarkState is always the first entry and is selected, so the list is never empty
+        ' and has a selection even with no allowed read modes.
         lEntry.Key = SELTReadMode.BookmarkState
         lEntry.Text = SELConvert.ToScreenAllowedReadMode(SELTReadMode.BookmarkState)
         lEntry.Value = SELTReadMode.BookmarkState
@@ -574,6 +576,7 @@ Public Class SelUIFormSettingsDialog
         cmbReadMode.Items.Add(lEntry)
 
         If pContext.SelectionObject.AllowedReadModes Is Nothing OrElse pContext.SelectionObject.AllowedReadModes.Length < 1 Then
+            cmbReadMode.SelectedIndex = 0
             Return
         End If
 
@@ -893,11 +896,13 @@ AddReadMode:
 
 
         ' Attributes
-        For Each lAtt As ISelAttribute In pContext.SelectionObject.Attributes
-            ' Every attribute is hidden first, so Default leaves none shown and rows removed
-            ' from the list become hidden.
-            lAtt.Visible = False
-        Next
+        If pContext.SelectionObject.Attributes IsNot Nothing Then
+            For Each lAtt As ISelAttribute In pContext.SelectionObject.Attributes
+                ' Every attribute is hidden first, so Default leaves none shown and rows removed
+                ' from the list become hidden.
+                lAtt.Visible = False
+            Next
+        End If
 
         If rdbCustom.Checked Then
             Dim lSelItem As ListViewItem

@@ -406,6 +406,41 @@ Public Class PublicControlsTests
         Next
     End Sub
 
+    ''' <summary>A host's characteristic that has no attribute collection.</summary>
+    Private Class InfoObjectWithoutAttributes
+        Inherits SelInfoObject
+        Implements ISelInfoObject
+
+        Public Sub New(ByVal iTechName As String)
+            MyBase.New(iTechName)
+        End Sub
+
+        Public Shadows ReadOnly Property Attributes() As ISelAttributes Implements ISelInfoObject.Attributes
+            Get
+                Return Nothing
+            End Get
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub SettingsOpenForACharacteristicWithoutAttributes()
+        Dim lContext As ISelContext = New SelContext(New InfoObjectWithoutAttributes("0COUNTRY"), New SelGetMetaData(New SelRfcInterface))
+        lContext.ValueSource.LoadInfoObject("0COUNTRY", lContext.SelectionObject)
+        Dim lDialog As SelUIFormSettingsDialog = SettingsDialog(lContext)
+        Assert.True(lDialog.Visible)
+        Assert.False(lDialog.tbcSettings.TabPages.Contains(lDialog.tbpAttributes))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsCustomReadModeWithoutAllowedModesTakesTheOneOffered()
+        Dim lContext As ISelContext = SettingsContext()
+        CType(lContext.SelectionObject, SelInfoObject).AllowedReadModes = New SELTReadMode() {}
+        Dim lDialog As SelUIFormSettingsDialog = SettingsDialog(lContext)
+        lDialog.rdbCustReadMode.Checked = True
+        lDialog.btnOK.PerformClick()
+        Assert.Equal(SELTReadMode.BookmarkState, lContext.SelectionObject.UserSetReadMode)
+    End Sub
+
     <Fact>
     Public Sub SettingsCancelWritesNothing()
         Dim lContext As ISelContext = SettingsContext()
