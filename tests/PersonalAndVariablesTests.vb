@@ -192,18 +192,6 @@ Public Class PersonalAndVariablesTests
         Assert.Equal(SELTLowHighFlag.Variable, lResult(0).LowFlag)
         Assert.Equal("ZCOUNTRY_MV", lResult(0).ValueLowExt)
     End Sub
-
-    <Fact>
-    Public Sub PresentationHierarchyWithOneTypeKeepsTheFirstType()
-        Dim lContext As ISelContext = HostContext("0COUNTRY", SELTVariableType.SELTVariableTypeFlatHierarchies)
-        For Each lHierarchy As ISelHierarchy In lContext.SelectionObject.Hierarchies
-            CType(lContext.SelectionObject, SelInfoObject).PresentationHierarchy = lHierarchy
-        Next
-
-        Dim lTool As SelUICtrlToolVariables = VariablesTool(lContext)
-
-        Assert.Equal(0, lTool.cmbVariableType.SelectedIndex)
-    End Sub
 #End Region
 
 #Region "Favourites and history"

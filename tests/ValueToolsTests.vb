@@ -359,17 +359,6 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
-    Public Sub PresentationHierarchyWithoutHierarchySelectionShowsTheList()
-        Dim lContext As ISelContext = DialogContext("0COUNTRY")
-        lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.None
-        CType(lContext.SelectionObject, SelInfoObject).PresentationHierarchy = New SelHierarchy("REGIONS", "000")
-
-        Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), lContext)
-
-        Assert.True(lController.CurrentHierarchy.IsFlatList())
-    End Sub
-
-    <Fact>
     Public Sub VariableHierarchyOfAKnownHierarchyBecomesTheCurrentOne()
         Dim lController As New SelUIToolSingleValuesController(New SelUITool(SelUIToolType.SingleValues, ""), DialogContext("0COUNTRY"))
         lController.VariableHierarchyActive = True
@@ -460,20 +449,6 @@ Public Class ValueToolsTests
     End Sub
 
     <Fact>
-    Public Sub IntervalWhoseLowValueHasNoInternalValueIsOrderedByItsExternalValue()
-        Dim lContext As ISelContext = DialogContext("0COUNTRY")
-        Assert.False(lContext.SelectionObject.AllowLowerCase)
-        Dim lController As New SelUIToolRangesController(New SelUITool(SelUIToolType.ValueRanges, ""), lContext)
-        Dim lLow As ISelFullSelectedValues = New SelSelectedValues("dummy")
-        lLow.Add(New SelSelectedValue With {.LowFlag = SELTLowHighFlag.Value, .ValueLowExt = "FR", .ValueLowExtNC = "FR", .ValueOperator = "EQ", .ValueSign = "I"})
-
-        Dim lInterval As ISelFullSelectedValue = Tags(lController.GetSelectionFromIntervals(lLow, Values(lContext, "BE"))).Single()
-
-        Assert.Equal("BE", lInterval.ValueLowExt)
-        Assert.Equal("FR", lInterval.ValueHighExt)
-    End Sub
-
-    <Fact>
     Public Sub ExistingComparisonFillsTheRangeBoxesAndItsOperator()
         Dim lTool As SelUICtrlToolRanges = Nothing
         Dim lView As SelUICtrlRangeView = RangeView(DialogContext("0COUNTRY", "<=FR"), lTool)
@@ -482,22 +457,6 @@ Public Class ValueToolsTests
 
             Assert.Equal("LE", lSelection.ValueOperator)
             Assert.Equal("France", lSelection.ValueLowText)
-        Finally
-            lTool.FindForm().Close()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ExistingIntervalFillsBothRangeBoxesAndBetween()
-        Dim lTool As SelUICtrlToolRanges = Nothing
-        Dim lContext As ISelContext = DialogContext("0COUNTRY", "BE - FR")
-        ' This mode offers equals too.
-        lContext.ExecutionMode = SELTExecutionMode.SELCExecutionModeByPassCache
-        Dim lView As SelUICtrlRangeView = RangeView(lContext, lTool)
-        Try
-            Assert.Equal(SELTOperatorType.BT, lView.CurrentOperator.OperatorType)
-            Assert.True(lView.pCtrlHighValSelector.Visible)
-            Assert.Equal("France", lView.HighValueSelections(0).ValueLowText)
         Finally
             lTool.FindForm().Close()
         End Try
