@@ -1508,10 +1508,10 @@ DDPreSelectionDone:
     ''' </summary>
     Public Property IsNonExisitngMasterDataValuesSupported As Boolean
         Set(value As Boolean)
-            var_IsNonExisitngMasterDataValuesSupported = value
+            pIsNonExistingMasterDataValuesSupported = value
         End Set
         Get
-            Return var_IsNonExisitngMasterDataValuesSupported
+            Return pIsNonExistingMasterDataValuesSupported
         End Get
     End Property
 End Class

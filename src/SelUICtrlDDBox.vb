@@ -4,7 +4,7 @@ Partial Public Class SelUICtrlDDBox
     Inherits System.Windows.Forms.UserControl
     Implements com.sap.bi.et.selector.api.ISelSelector
 
-    Dim var_IsNonExisitngMasterDataValuesSupported As Boolean = False
+    Dim pIsNonExistingMasterDataValuesSupported As Boolean = False
 
     'GLOBAL MEMBERVARIABLES
     Dim pIsEditable As Boolean = False
