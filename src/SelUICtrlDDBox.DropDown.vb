@@ -93,38 +93,38 @@ Partial Public Class SelUICtrlDDBox
 
         If Not Me.cbxValueHelp.SelectedItem Is Nothing Then
 
-            Dim sImmediateValue As Object
+            Dim oEntryValue As Object
 
             ' An entry's Value is one of four kinds. It is a String for the blank entry,
             ' ISelFullSelectedValues for a multi-value preselection, ISelPersonalValue for a value
             ' set, or a single ISelFullSelectedValue. Each kind takes its own branch below.
-            sImmediateValue = CType(Me.cbxValueHelp.SelectedItem, SelComboBoxEntry).Value
+            oEntryValue = CType(Me.cbxValueHelp.SelectedItem, SelComboBoxEntry).Value
 
-            If Not TypeOf sImmediateValue Is ISelPersonalValue Then
+            If Not TypeOf oEntryValue Is ISelPersonalValue Then
 
                 ' Only the blank entry built in FillPreSelectionEntries carries a String value.
                 ' Choosing it leaves pValues empty, which is how the user clears the selection
                 ' from a DropDownList combo.
-                If TypeOf sImmediateValue Is String Then
+                If TypeOf oEntryValue Is String Then
 
                     ' Do nothing. The value help combo does not contain any Value(s)
 
-                ElseIf TypeOf sImmediateValue Is ISelFullSelectedValues Then
+                ElseIf TypeOf oEntryValue Is ISelFullSelectedValues Then
                     ' Currrently this is just a place holder for future enhancement. 
                     ' The value help combo does not allow multiple values.
-                    For Each oSelectedValue As ISelFullSelectedValue In CType(sImmediateValue, ISelFullSelectedValues)
+                    For Each oSelectedValue As ISelFullSelectedValue In CType(oEntryValue, ISelFullSelectedValues)
                         Me.pValues.Add(oSelectedValue)
                     Next
                 Else
                     ' Single value. Verify if this value has already been added to collection of values; 
                     ' if not then the value can be added.
-                    Dim oSelvalue As ISelFullSelectedValue = CType(sImmediateValue, ISelFullSelectedValue)
+                    Dim oSelvalue As ISelFullSelectedValue = CType(oEntryValue, ISelFullSelectedValue)
                     If Not Me.pValues.Contains(SELConvert.ToSelectedValueKey(oSelvalue)) Then
                         Me.pValues.Add(oSelvalue)
                     End If
                 End If
             Else
-                AddValueSetToSelection(CType(sImmediateValue, ISelPersonalValue), CType(Me.cbxValueHelp.SelectedItem, SelComboBoxEntry))
+                AddValueSetToSelection(CType(oEntryValue, ISelPersonalValue), CType(Me.cbxValueHelp.SelectedItem, SelComboBoxEntry))
             End If
 
             ' Validating the input string is not Required in case of a ddbox.
@@ -461,7 +461,7 @@ Partial Public Class SelUICtrlDDBox
     ''' </summary>
     ''' <param name="iValueSet">Selected value</param>
     ''' <remarks></remarks>
-    Private Sub AddValueSetToSelection(ByVal iValueSet As ISelPersonalValue, ByRef cEntry As SelComboBoxEntry)
+    Private Sub AddValueSetToSelection(ByVal iValueSet As ISelPersonalValue, ByRef iEntry As SelComboBoxEntry)
 
         ''If the object selected is a Value Set set we need to first explode this Value Set set into it's constituent elements 
         ''and then put all those individual elements into the pValues Collection
@@ -494,7 +494,7 @@ Partial Public Class SelUICtrlDDBox
                 ' This rebuilds the items and selects the new preselection entry. The chosen
                 ' entry's text is then set to the resulting combo text.
                 Me.SetTextForCombo(Me.pValues)
-                cEntry.Text = Me.cbxValueHelp.Text
+                iEntry.Text = Me.cbxValueHelp.Text
             End If
         End If
     End Sub
@@ -506,7 +506,7 @@ Partial Public Class SelUICtrlDDBox
 
     Private Sub FillAllValues()
         If Not CType(pContext.SelectionObject, ISelAttribute).AllowValues Then Exit Sub
-        Dim oldData As ISelGetMetaData
+        Dim oGetMetadata As ISelGetMetaData
 
 
         If Me.pContext.ValueSource.SupportsValues = SELTSupport.NotSupported Then
@@ -514,32 +514,32 @@ Partial Public Class SelUICtrlDDBox
         End If
 
         If Me.pContext.ValueSource.SupportsValues = SELTSupport.Supported Then
-            oldData = Me.pContext.ValueSource
+            oGetMetadata = Me.pContext.ValueSource
         Else
-            oldData = SelUIUtil.DefaultValueSource
+            oGetMetadata = SelUIUtil.DefaultValueSource
         End If
 
         If Me.pContext.ValueSource.Values Is Nothing Then
-            oldData.LoadValues(Me.pContext.SelectionObject, Me.pContext.SelectionObject.SelectionConditions, Me.pContext.SelectionObject.Attributes, False)
+            oGetMetadata.LoadValues(Me.pContext.SelectionObject, Me.pContext.SelectionObject.SelectionConditions, Me.pContext.SelectionObject.Attributes, False)
         End If
 
         Me.InitDisplayMode()
-        Me.FillDropDownEntries(oldData.Values)
+        Me.FillDropDownEntries(oGetMetadata.Values)
 
     End Sub
 
     Private Sub FillAllVariables()
 
-        Dim vtype As SELTSupport
+        Dim variablesSupport As SELTSupport
 
-        vtype = Me.pContext.ValueSource.SupportsVariables
+        variablesSupport = Me.pContext.ValueSource.SupportsVariables
         If Me.pContext.SelectionObject.AllowVariables Then
-            If vtype = SELTSupport.NotSupported Then
+            If variablesSupport = SELTSupport.NotSupported Then
                 Exit Sub
             End If
 
             Dim data As ISelGetMetaData
-            If vtype = SELTSupport.Supported Then
+            If variablesSupport = SELTSupport.Supported Then
                 data = Me.pContext.ValueSource
             Else
                 data = SelUIUtil.DefaultValueSource
@@ -817,16 +817,16 @@ DDPreSelectionDone:
         Else
             If Me.pContext.SelectionObject.MetaDataLoaded = False Then
                 Dim processResult As SELTProcessResult
-                Dim isValueHelp As Boolean = False
+                Dim keepValueHelpOff As Boolean = False
                 ' On the variable screen a False AllowValueHelp is set back to False after
                 ' LoadInfoObject. Loading the info object therefore cannot switch value help on.
                 If Me.pContext.SelectionObject.IsInVariableScreen And Not Me.pContext.SelectionObject.AllowValueHelp Then
                     ' This implies that the control did not have data to show value help.
                     ' The value help flag is restored after the info object has been loaded.
-                    isValueHelp = True
+                    keepValueHelpOff = True
                 End If
                 processResult = pContext.ValueSource.LoadInfoObject(CType(Me.pContext.SelectionObject, ISelAttribute).TechName, Me.pContext.SelectionObject)
-                If isValueHelp Then
+                If keepValueHelpOff Then
                     CType(Me.pContext.SelectionObject, ISelAttribute).AllowValueHelp = False
                 End If
                 ' DeactivateValueSource means the context's source could not serve the request, so
@@ -1127,7 +1127,7 @@ DDPreSelectionDone:
         Dim oInputValuesToBeChecked As ISelFullSelectedValues
 
         'Variable for the output error text
-        Dim sOuputErrTxt As String
+        Dim sOutputErrTxt As String
 
 
         'Produces an UI Selector instance of type SelSelectorUI.
@@ -1156,12 +1156,12 @@ DDPreSelectionDone:
                     pContext.ValueSource.ValidateInputString(CType(Me.cbxValueHelp, ComboBox).Text,
                                                              pContext.SelectionObject,
                                                              Me.pContext.SelectionObject.ActiveHierarchy,
-                                                             oInputValuesToBeChecked, oErrorValues, sOuputErrTxt)
+                                                             oInputValuesToBeChecked, oErrorValues, sOutputErrTxt)
 
                 Else
                     pContext.ValueSource.ValidateInputString(SelUIUtil.ValidateTextString, pContext.SelectionObject,
                                                              Me.pContext.SelectionObject.ActiveHierarchy,
-                                                             oInputValuesToBeChecked, oErrorValues, sOuputErrTxt)
+                                                             oInputValuesToBeChecked, oErrorValues, sOutputErrTxt)
                 End If
             End If
 
