@@ -420,7 +420,6 @@ Partial Public Class SelUICtrlDDBox
 
                 SelUIUtil.GetBestMatchedHierarchy(oHierarchy, Me.pContext.SelectionObject.Hierarchies, Me.pContext.ValueSource)
 
-                'Step 1
                 Me.pContext.ValueSource.LoadHierHistory( _
                                     Me.pContext.SelectionObject, _
                                     oHierarchy, _
