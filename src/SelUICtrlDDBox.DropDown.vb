@@ -173,7 +173,7 @@ Partial Public Class SelUICtrlDDBox
         GetErrorString = ""
         If Not iErrorValues Is Nothing AndAlso iErrorValues.Count > 0 Then
             GetErrorString = SELTexts.ErrorMessageToolTip & " : " & vbCrLf
-            For Each oSelectedValue As ISelFullSelectedValue In CType(iErrorValues, ISelFullSelectedValues)
+            For Each oSelectedValue As ISelFullSelectedValue In iErrorValues
                 GetErrorString = GetErrorString & oSelectedValue.ValueLowExt & vbCrLf
             Next
         End If
@@ -186,7 +186,7 @@ Partial Public Class SelUICtrlDDBox
         GetWarningString = ""
         If Not iErrorValues Is Nothing AndAlso iErrorValues.Count > 0 Then
             GetWarningString = SELTexts.ValueNotInMasterData & cCOLON_SEPARATOR
-            For Each oSelectedValue As ISelFullSelectedValue In CType(iErrorValues, ISelFullSelectedValues)
+            For Each oSelectedValue As ISelFullSelectedValue In iErrorValues
                 GetWarningString = GetWarningString & oSelectedValue.ValueLowExt & ";"
             Next
         End If
@@ -232,7 +232,7 @@ Partial Public Class SelUICtrlDDBox
         If Me.pValidationRequired Then
             ' The typed text is kept for ValidateValuesIfNeeded, which prefers it over the combo
             ' text.
-            SelUIUtil.ValidateTextString = CType(Me.cbxValueHelp, ComboBox).Text
+            SelUIUtil.ValidateTextString = Me.cbxValueHelp.Text
         End If
 
         Me.ValidateValuesIfNeeded()
@@ -981,7 +981,7 @@ DDPreSelectionDone:
     Private Sub ValidateValuesIfNeeded()
 
         ' The 2 lines below ensure that the Warning function in the BEx Variable Screen be called when the User clears the combo box into which he has previously entered a value.
-        If CType(Me.cbxValueHelp, ComboBox).Text.Contains("{") And Me.Parent.Name = "BExVarScreen" Then
+        If Me.cbxValueHelp.Text.Contains("{") And Me.Parent.Name = "BExVarScreen" Then
             Me.pValidationRequired = True
         End If
 
@@ -1027,7 +1027,7 @@ DDPreSelectionDone:
             ' copy the old values to the newvalues automatically.
 
             If SelUIUtil.ValidateTextString = "" Or SelUIUtil.ValidateTextString = String.Empty Then
-                pContext.ValueSource.ValidateInputString(CType(Me.cbxValueHelp, ComboBox).Text, pContext.SelectionObject, Me.pContext.SelectionObject.ActiveHierarchy, Me.pValues, oErrorValues, sTooltip)
+                pContext.ValueSource.ValidateInputString(Me.cbxValueHelp.Text, pContext.SelectionObject, Me.pContext.SelectionObject.ActiveHierarchy, Me.pValues, oErrorValues, sTooltip)
             Else
                 pContext.ValueSource.ValidateInputString(SelUIUtil.ValidateTextString, pContext.SelectionObject, Me.pContext.SelectionObject.ActiveHierarchy, Me.pValues, oErrorValues, sTooltip)
             End If
@@ -1087,7 +1087,7 @@ DDPreSelectionDone:
 
                 ' This code highlights the invalid selection for user
                 ' Select() is used to highlight the text that is selected
-                Me.cbxValueHelp.Select(0, CType(Me.cbxValueHelp, ComboBox).Text.Length)
+                Me.cbxValueHelp.Select(0, Me.cbxValueHelp.Text.Length)
                 errProvider.SetIconAlignment(Me, ErrorIconAlignment.MiddleRight)
                 ' A padding of -30 moves the icon 30 pixels to the left of the default MiddleRight
                 ' position.
@@ -1152,7 +1152,7 @@ DDPreSelectionDone:
 
                 ' Specifies if any value entered by user via input box or ddbox is to be checked or not
                 If SelUIUtil.ValidateTextString = "" Or SelUIUtil.ValidateTextString = String.Empty Then
-                    pContext.ValueSource.ValidateInputString(CType(Me.cbxValueHelp, ComboBox).Text,
+                    pContext.ValueSource.ValidateInputString(Me.cbxValueHelp.Text,
                                                              pContext.SelectionObject,
                                                              Me.pContext.SelectionObject.ActiveHierarchy,
                                                              oInputValuesToBeChecked, oErrorValues, sOutputErrTxt)

@@ -76,7 +76,7 @@ Partial Public Class SelUICtrlDDBox
         If IsHierEditable OrElse IsVarNodeToResolve Then
             If Not pIgnoreTextChangedEvent Then
                 ' If Text is equal to Empty
-                If CType(cbxValueHelp, ComboBox).Text = "" Then
+                If cbxValueHelp.Text = "" Then
                     SetDirty = False
                 Else
                     SetDirty = True
@@ -189,7 +189,7 @@ Partial Public Class SelUICtrlDDBox
                 FillTextSelections()
             Else
                 If pValidationRequired Then
-                    SelUIUtil.ValidateTextString = CType(cbxValueHelp, ComboBox).Text
+                    SelUIUtil.ValidateTextString = cbxValueHelp.Text
                 End If
                 ValidateValuesIfNeeded()
             End If
