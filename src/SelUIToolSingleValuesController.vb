@@ -314,14 +314,14 @@ Friend Class SelUIToolSingleValuesController
                 ' does in it, and keeps the valid ones.
                 Dim lFilteredErrorValues As New SelSelectedValues("dummy")
                 Dim lFilterValues As New SelSelectedValues("dummy")
-                Dim lSearchForKeyInInputStr As Boolean = Context.AllowContainsPattern
+                Dim lAllowContainsPattern As Boolean = Context.AllowContainsPattern
                 For Each lError As ISelFullSelectedValue In eErrorValues
                     ' Only contains/not-contains pattern entries can be rescued, and only when
                     ' patterns are allowed and the field takes more than one value. They come
                     ' back as a warning. Every other invalid entry is reported as an error and
                     ' dropped.
                     If lError.ValueOperator.Equals("CP") Or lError.ValueOperator.Equals("NP") Then
-                        If lSearchForKeyInInputStr And Context.SelectionObject.ValueMultiplicity <> SELTMultiplicity.SELTSingle Then
+                        If lAllowContainsPattern And Context.SelectionObject.ValueMultiplicity <> SELTMultiplicity.SELTSingle Then
                             lValidValues.Add(lError)
                             lFilterValues.Add(lError)
                         Else
@@ -332,13 +332,13 @@ Friend Class SelUIToolSingleValuesController
                     End If
                 Next
                 lInvalidText = GetWarningString(lFilterValues)
-                Dim lInvalidText2 As String = GetWarningString(lFilteredErrorValues)
+                Dim lErrorText As String = GetWarningString(lFilteredErrorValues)
 
                 If lInvalidText <> "" Then
                     SELErrorHandler.ShowWarning(lInvalidText)
                 End If
-                If lInvalidText2 <> "" Then
-                    SELErrorHandler.ShowError(lInvalidText2)
+                If lErrorText <> "" Then
+                    SELErrorHandler.ShowError(lErrorText)
                 End If
 
                 If lValidValues.Count <> 0 Then
@@ -1056,12 +1056,12 @@ Friend Class SelUIToolSingleValuesController
 
         If Context.ValueSource.SupportsHierNodes = SELTSupport.SELTDoesNotSupport Then Return Nothing
         Dim lNodes As SelUITreeNodes
-        Dim MValueSource As ISelGetMetaData
+        Dim lValueSource As ISelGetMetaData
 
         If Me.Context.ValueSource.SupportsHierNodes = SELTSupport.SELTUseThirdParSup Then
-            MValueSource = Me.Context.ValueSource
+            lValueSource = Me.Context.ValueSource
         Else
-            MValueSource = SELUIUtil.DefaultValueSource
+            lValueSource = SELUIUtil.DefaultValueSource
         End If
 
         Dim lParentNode As ISelHierNodeValue
@@ -1069,13 +1069,13 @@ Friend Class SelUIToolSingleValuesController
         ' into the parent node and then read back from its Children.
         If pReadParams.ParentNode Is Nothing Then
             OnLongFetchInitiated()
-            MValueSource.LoadHierNodes(Me.Context.SelectionObject, pReadParams.Hierarchy.FullHierarchy, Nothing,
+            lValueSource.LoadHierNodes(Me.Context.SelectionObject, pReadParams.Hierarchy.FullHierarchy, Nothing,
                                     False, True)
             OnLongFetchCompleted()
-            lNodes = CreateTreeNodes(MValueSource.HierNodeValues)
+            lNodes = CreateTreeNodes(lValueSource.HierNodeValues)
         Else
             lParentNode = pReadParams.ParentNode.Tag
-            MValueSource.LoadChildNodes(Context.SelectionObject, lParentNode, Nothing, pReadParams.Hierarchy.FullHierarchy)
+            lValueSource.LoadChildNodes(Context.SelectionObject, lParentNode, Nothing, pReadParams.Hierarchy.FullHierarchy)
             lNodes = CreateTreeNodes(lParentNode.Children)
         End If
         Return lNodes
