@@ -467,9 +467,9 @@ Partial Friend Class SelUICtrlToolSingleValues
 		' Operator checks apply only to flat lists. Hierarchy searches go straight to
 		' UpdateData.
 		If [Controller].CurrentHierarchy.IsFlatList() Then
-			' SearchNotAllowed returns True only when every current condition's operator is
+			' IsSearchAllowed returns True only when every current condition's operator is
 			' permitted. Otherwise it has already shown an error and no reload happens.
-			lIsSearchAllowed = SearchNotAllowed()
+			lIsSearchAllowed = IsSearchAllowed()
 		End If
 
 		If lIsSearchAllowed Then [Controller].UpdateData()
@@ -1142,7 +1142,7 @@ Partial Friend Class SelUICtrlToolSingleValues
 	''' Stops at the first condition whose operator is not permitted and shows one error for it.
 	''' With no conditions it returns True.
 	''' </summary>
-	Private Function SearchNotAllowed() As Boolean
+	Private Function IsSearchAllowed() As Boolean
 
 		Dim lAttribute As com.sap.bi.et.selector.api.ISelAttribute
 
