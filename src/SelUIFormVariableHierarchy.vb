@@ -829,17 +829,17 @@ Friend Class SelUIFormVariableHierarchy
 			cmbHierVersion.SelectedItem = Nothing
 			cmbHierVersion.Items.Clear()
 
-			For Each heirObject As SelUIHierarchy In pVersionedHierarchies
-				If heirObject.Name = lComboEntry.Key Then
+			For Each lHier As SelUIHierarchy In pVersionedHierarchies
+				If lHier.Name = lComboEntry.Key Then
 
-					For Each item As String In heirObject.HierVersionCollection
+					For Each item As String In lHier.HierVersionCollection
 						If Not cmbHierVersion.Items.Contains(item) Then
 							cmbHierVersion.Items.Add(item)
 						End If
 					Next
 
 					lValue = New SelSelectionCondition
-					lValue.LowValue = heirObject.Version
+					lValue.LowValue = lHier.Version
 
 					lValue.ObjName = "0HIER_VERS"
 
@@ -1003,26 +1003,26 @@ Friend Class SelUIFormVariableHierarchy
 
            Dim lComboEntry As SelComboBoxEntry = CType(tempHierName, SelComboBoxEntry)
 
-           For Each heirObject As SelUIHierarchy In pHierarchies
+           For Each lHier As SelUIHierarchy In pHierarchies
 
                ' The version may be Nothing here because OnHierNameChanged clears the version
                ' selection before it refills the list.
-               If Not pVersionSelected AndAlso (heirObject.Name.ToString = lComboEntry.Key.ToString) AndAlso (tempHierVersion IsNot Nothing AndAlso heirObject.Version.ToString = tempHierVersion.ToString) Then
+               If Not pVersionSelected AndAlso (lHier.Name.ToString = lComboEntry.Key.ToString) AndAlso (tempHierVersion IsNot Nothing AndAlso lHier.Version.ToString = tempHierVersion.ToString) Then
 
 
                    cmbHierName.Items.Remove(cmbHierName.SelectedItem)
 
                    Dim lEntry As SelComboBoxEntry = New SelComboBoxEntry()
-                   lEntry.Key = heirObject.Name
+                   lEntry.Key = lHier.Name
 
-                   Dim lText As String = heirObject.FullHierarchy.DisplayText
+                   Dim lText As String = lHier.FullHierarchy.DisplayText
                    If Len(lText) < 1 Then
-                       lText = "'" & heirObject.Name & "'"
+                       lText = "'" & lHier.Name & "'"
                    End If
 
-                   lEntry.Text = SelUIGlobal.DisplayText(heirObject.Name, lText, pDisplayMode, False)
+                   lEntry.Text = SelUIGlobal.DisplayText(lHier.Name, lText, pDisplayMode, False)
                    lEntry.LongText = lText
-                   lEntry.Value = heirObject
+                   lEntry.Value = lHier
 
                    ' pSelectionFromQD is set only after the hierarchy from the stored selection
                    ' has been selected and its events have run. The next matching version change
