@@ -998,16 +998,15 @@ Friend Class SelUIFormVariableHierarchy
        ''' second pass from replacing the entry again. Only the first match is used.
        ''' </summary>
        Private Sub cmbHierVersion_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbHierVersion.SelectedIndexChanged
-           Dim tempHierName As Object = cmbHierName.SelectedItem
-           Dim tempHierVersion As Object = cmbHierVersion.SelectedItem
+           Dim lSelectedVersion As Object = cmbHierVersion.SelectedItem
 
-           Dim lComboEntry As SelComboBoxEntry = CType(tempHierName, SelComboBoxEntry)
+           Dim lComboEntry As SelComboBoxEntry = CType(cmbHierName.SelectedItem, SelComboBoxEntry)
 
            For Each lHier As SelUIHierarchy In pHierarchies
 
                ' The version may be Nothing here because OnHierNameChanged clears the version
                ' selection before it refills the list.
-               If Not pVersionSelected AndAlso (lHier.Name.ToString = lComboEntry.Key.ToString) AndAlso (tempHierVersion IsNot Nothing AndAlso lHier.Version.ToString = tempHierVersion.ToString) Then
+               If Not pVersionSelected AndAlso (lHier.Name.ToString = lComboEntry.Key.ToString) AndAlso (lSelectedVersion IsNot Nothing AndAlso lHier.Version.ToString = lSelectedVersion.ToString) Then
 
 
                    cmbHierName.Items.Remove(cmbHierName.SelectedItem)
