@@ -128,14 +128,14 @@ Friend Class SelUIDialogController
             If pSelectionItems.Count Then
                 For Each lItem As ISelUISelectionItem In pSelectionItems
                     lItem.IsExcluded = pExclude
-                    Dim tSignType As SELTSignType
+                    Dim lSignType As SELTSignType
                     If pExclude Then
-                        tSignType = SELTSignType.Excluding
+                        lSignType = SELTSignType.Excluding
                     Else
-                        tSignType = SELTSignType.Including
+                        lSignType = SELTSignType.Including
                     End If
                     ' The sign is stored in its ABAP form on the selected value.
-                    CType(CType(lItem.Tag, ISelFullSelectedValue), ISelSelectedValue).ValueSign = SELConvert.ToAbap(tSignType)
+                    CType(CType(lItem.Tag, ISelFullSelectedValue), ISelSelectedValue).ValueSign = SELConvert.ToAbap(lSignType)
                 Next
                 RaiseEvent SelectionChanged()
             End If
@@ -163,17 +163,17 @@ Friend Class SelUIDialogController
             If Not .SelectionObject.AllowVariables Or .ValueSource.SupportsVariables = SELTSupport.No Then
                 Return Nothing
             End If
-            Dim tVS As ISelGetMetaData
+            Dim lVs As ISelGetMetaData
             ' Any support level other than No or Only falls back to the default value source.
             If .ValueSource.SupportsVariables = SELTSupport.Only Then
-                tVS = .ValueSource
+                lVs = .ValueSource
             Else
-                tVS = SelUIUtil.DefaultValueSource 'when VS does not support varaibles the default VS needs to support it
+                lVs = SelUIUtil.DefaultValueSource 'when VS does not support varaibles the default VS needs to support it
             End If
-            If tVS.Variables Is Nothing Then
-                tVS.LoadVariables(.SelectionObject)
+            If lVs.Variables Is Nothing Then
+                lVs.LoadVariables(.SelectionObject)
             End If
-            Return tVS.Variables
+            Return lVs.Variables
         End With
     End Function
 
@@ -203,12 +203,12 @@ Friend Class SelUIDialogController
 
                 For Each lItem As SelUISelectionItem In pSelection
 
-                    Dim tFullValue As ISelFullSelectedValue = CType(lItem.Tag, ISelFullSelectedValue)
+                    Dim lFullValue As ISelFullSelectedValue = CType(lItem.Tag, ISelFullSelectedValue)
 
                     ' The shared conversion mode is set to this context's mode before every
                     ' conversion.
                     SELConvert.executionMode = Me.Context.ExecutionMode
-                    lValue = SELConvert.ToPersonalValue(tFullValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
+                    lValue = SELConvert.ToPersonalValue(lFullValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
 
                     If lValue IsNot Nothing Then
                         If Not lVs.History.Contains(lValue.Key) Then
