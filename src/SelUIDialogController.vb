@@ -135,7 +135,7 @@ Friend Class SelUIDialogController
                         lSignType = SELTSignType.Including
                     End If
                     ' The sign is stored in its ABAP form on the selected value.
-                    CType(CType(lItem.Tag, ISelFullSelectedValue), ISelSelectedValue).ValueSign = SELConvert.ToAbap(lSignType)
+                    CType(lItem.Tag, ISelFullSelectedValue).ValueSign = SELConvert.ToAbap(lSignType)
                 Next
                 RaiseEvent SelectionChanged()
             End If
@@ -456,7 +456,7 @@ Friend Class SelUIDialogController
         End If
 
         If (mContext.SelectionObject.ValueMultiplicity > 0 Or mContext.SelectionObject.HierMultiplicity > 0) _
-            AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
+            AndAlso mContext.SelectionObject.AllowValues Then
             lTool = New SelUITool(SelUIToolType.SingleValues, SELTexts.SingleValues)
             mTools.Add(lTool)
         End If
@@ -498,9 +498,9 @@ Friend Class SelUIDialogController
                 If mContext.SelectionObject.AllowHistory And Not SelUIUtil.IsActiveANA_DFT_SEL_SCR_SV Then
                     mCurrentTool = mTools.Item(SelUIToolType.History)
                 ElseIf (mContext.SelectionObject.ValueMultiplicity > 0 OrElse mContext.SelectionObject.HierMultiplicity > 0) _
-                    AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
+                    AndAlso mContext.SelectionObject.AllowValues Then
                     mCurrentTool = mTools.Item(SelUIToolType.SingleValues)
-                ElseIf mContext.SelectionObject.RangeMultiplicity > 0 AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
+                ElseIf mContext.SelectionObject.RangeMultiplicity > 0 AndAlso mContext.SelectionObject.AllowValues Then
                     mCurrentTool = mTools.Item(SelUIToolType.ValueRanges)
                 Else
                     SelectCurrentTool(SELTStartMode.Standard)
@@ -548,7 +548,7 @@ Friend Class SelUIDialogController
     End Sub
 
     Private Sub InitExclude()
-        mAllowExclude = CType(mContext.SelectionObject, ISelAttribute).AllowExcludeOption
+        mAllowExclude = mContext.SelectionObject.AllowExcludeOption
     End Sub
 
     ''' <summary>
@@ -556,9 +556,9 @@ Friend Class SelUIDialogController
     ''' attribute's own presentation type. The mode can still end as Default.
     ''' </summary>
     Private Sub InitDisplayMode()
-        mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).UserSetPresentationType)
+        mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.SelectionObject.UserSetPresentationType)
         If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.DisplayFormat)
-        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).PresentationType)
+        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.SelectionObject.PresentationType)
     End Sub
 
     Private Sub SetCurrentTool(ByVal pTool As SelUITool)

@@ -1048,7 +1048,7 @@ Public Class SelUIUtil
         Else
             ' With variables but no values, only variable conditions are built, from the value
             ' multiplicity.
-            If Not CType(iContext.SelectionObject, ISelAttribute).AllowValues Then
+            If Not iContext.SelectionObject.AllowValues Then
                 lToolType = SelUIToolType.SingleValues
                 lView = SelUIViewType.Variables
                 lMultiplicity = iContext.SelectionObject.ValueMultiplicity
@@ -1321,7 +1321,7 @@ Public Class SelUIUtil
         lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Single
         lContext.SelectionObject.RangeMultiplicity = SELTMultiplicity.NoVB
         lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.NoVB
-        CType(lContext.SelectionObject, ISelAttribute).AllowValueHelp = iAllowValueHelp
+        lContext.SelectionObject.AllowValueHelp = iAllowValueHelp
         lContext.SelectionObject.AllowSettings = iInfoObject.AllowSettings
         lContext.SelectionObject.AllowRestrictions = iInfoObject.AllowRestrictions
         lContext.SelectionObject.SelectionConditions = iInfoObject.SelectionConditions
@@ -1352,7 +1352,7 @@ Public Class SelUIUtil
         Dim lVariables As ISelVariables
 
         ' Results go into a new collection; iAllVariables is not changed.
-        lVariables = CType(iAllVariables.CreateVariables(), Global.com.sap.bi.et.selector.api.ISelVariables)
+        lVariables = iAllVariables.CreateVariables()
 
         If iOnlyDateVariables Then
             ' Automatic collects Input variables first, then Processing ones.
