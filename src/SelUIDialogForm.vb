@@ -477,11 +477,11 @@ Partial Friend Class SelUIDialogForm
         If mExpanded Then
             ' Expanded always resets to an even split whatever the ratio. A form width of 800
             ' gives a left width of (800 - 8) / 2 = 396.
-            HRealignFromNewLeftWidth(CShort((CDbl(Me.Width - 8) / 2.0)))
+            HRealignFromNewLeftWidth(CShort((CDbl(Me.Width - SelUILayout.FormRightBorderPadding) / 2.0)))
         Else
             ' Collapsed keeps the measured ratio: a form width of 600 with ratio 1 gives a left
             ' width of 592. The result must fit in a Short.
-            HRealignFromNewLeftWidth(CShort(CDbl(Me.Width - 8) * mLastLeftRightRatio))
+            HRealignFromNewLeftWidth(CShort(CDbl(Me.Width - SelUILayout.FormRightBorderPadding) * mLastLeftRightRatio))
         End If
     End Sub
 
@@ -1164,7 +1164,7 @@ Partial Friend Class SelUIDialogForm
         ' The right panel takes what is left after the left panel, the same 8 that DoInitialLayout
         ' adds to the form width, and 2 more. A form width of 598 with a left width of 290 gives a
         ' right width of 298.
-        pnlAreaTopRight.Width = Me.Width - pnlAreaTopLeft.Width - 8 - 2
+        pnlAreaTopRight.Width = Me.Width - pnlAreaTopLeft.Width - SelUILayout.FormRightBorderPadding - 2
         HCascadePanelRealignFromTop(False)
     End Sub
 
@@ -1407,18 +1407,18 @@ Partial Friend Class SelUIDialogForm
         If mExpanded = True Then
             ' Expanded: left 290, right 300, minimum 595 x 350. Collapsed: left 350, right 0,
             ' minimum 350 x 350.
-            pnlAreaTopLeft.Width = 290
-            pnlAreaTopRight.Width = 300
+            pnlAreaTopLeft.Width = SelUILayout.LeftAreaInitialWidthExpanded
+            pnlAreaTopRight.Width = SelUILayout.RightAreaInitialWidthExpanded
             ' MinimumSize is set before Me.Width. When collapsing, the minimum drops to 350 first;
             ' otherwise the 358 width below would be pushed back up to the old 595 minimum.
-            MinimumSize = New System.Drawing.Size(595, 350)
+            MinimumSize = New System.Drawing.Size(SelUILayout.FormMinWidthExpanded, SelUILayout.FormMinHeight)
         Else
             ' Hidden before it shrinks to nothing, or Mono takes the zero width for the new anchor
             ' distances of the selection pane's controls, which then outgrow it once expanded.
             Me.pnlAreaMiddleRight.Visible = False
-            pnlAreaTopLeft.Width = 350
+            pnlAreaTopLeft.Width = SelUILayout.LeftAreaInitialWidthSimple
             pnlAreaTopRight.Width = 0
-            MinimumSize = New System.Drawing.Size(350, 350)
+            MinimumSize = New System.Drawing.Size(SelUILayout.FormMinWidthSimple, SelUILayout.FormMinHeight)
         End If
 
         ' Panel positions are derived, not stored. The right panel starts where the left one ends,
@@ -1428,7 +1428,7 @@ Partial Friend Class SelUIDialogForm
         pnlAreaTop.Width = pnlAreaTopRight.Left + pnlAreaTopRight.Width
         HCascadePanelRealignFromTop(True)
         ' This 8 is the same margin that OnUserFormResize and HRealignFromNewLeftWidth subtract.
-        Me.Width = pnlAreaTop.Width + 8
+        Me.Width = pnlAreaTop.Width + SelUILayout.FormRightBorderPadding
 
         ' reset anchors to original values after width init
         Me.pnlAreaTop.Anchor = lSavLeft
