@@ -1222,17 +1222,17 @@ Partial Friend Class SelUIDialogForm
         Dim lSubMenu1 As MenuItem = New MenuItem(SELTexts.IncludeSelections, New EventHandler(AddressOf tbiSelInclude_Click))
         Dim lSubMenu2 As MenuItem = New MenuItem(SELTexts.ExcludeSelections, New EventHandler(AddressOf tbiSelExclude_Click))
 
-        Dim lSubMenu_3 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorAfterExclude As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu3 As MenuItem = New MenuItem(SELTexts.SaveSelections, New EventHandler(AddressOf tbiSelSave_Click))
 
-        Dim lSubMenu_4 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeDownload As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu4 As MenuItem = New MenuItem(SELTexts.DownloadSelections, New EventHandler(AddressOf tbiDownLoad_Click))
         Dim lSubMenu5 As MenuItem = New MenuItem(SELTexts.UploadSelections, New EventHandler(AddressOf tbiUpload_Click))
 
-        Dim lSubMenu_6 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeOffset As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu6 As MenuItem = New MenuItem(SELTexts.SetVariableOffset, New EventHandler(AddressOf tbiSelOffset_Click))
 
-        Dim lSubMenu_7 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeCut As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu7 As MenuItem = New MenuItem(SELTexts.Cut, New EventHandler(AddressOf menuCut_Click))
         Dim lSubMenu8 As MenuItem = New MenuItem(SELTexts.Copy, New EventHandler(AddressOf menuCopy_Click))
         Dim lSubMenu9 As MenuItem = New MenuItem(SELTexts.Paste, New EventHandler(AddressOf menuPaste_Click))
@@ -1243,19 +1243,19 @@ Partial Friend Class SelUIDialogForm
         If mController.AllowExclude() Then
             cxmMenu.MenuItems.Add(lSubMenu1)
             cxmMenu.MenuItems.Add(lSubMenu2)
-            cxmMenu.MenuItems.Add(lSubMenu_3)
+            cxmMenu.MenuItems.Add(lSeparatorAfterExclude)
         End If
 
         cxmMenu.MenuItems.Add(lSubMenu3)
-        cxmMenu.MenuItems.Add(lSubMenu_4)
+        cxmMenu.MenuItems.Add(lSeparatorBeforeDownload)
         cxmMenu.MenuItems.Add(lSubMenu4)
         cxmMenu.MenuItems.Add(lSubMenu5)
-        cxmMenu.MenuItems.Add(lSubMenu_6)
+        cxmMenu.MenuItems.Add(lSeparatorBeforeOffset)
         cxmMenu.MenuItems.Add(lSubMenu6)
 
         ' Cut, copy and paste exist only with EHP1.
         If SELCapabilities.isEHP1 Then
-            cxmMenu.MenuItems.Add(lSubMenu_7)
+            cxmMenu.MenuItems.Add(lSeparatorBeforeCut)
             cxmMenu.MenuItems.Add(lSubMenu7)
             cxmMenu.MenuItems.Add(lSubMenu8)
             cxmMenu.MenuItems.Add(lSubMenu9)
