@@ -892,7 +892,7 @@ Partial Friend Class SelUIDialogForm
         Dim lVarOffsetPossible As Boolean
         Dim lMenuItemEnable As Boolean = False
         Dim lDownloadAllowed As Boolean
-        Dim lSaveFavoriteAllowed As Boolean
+        Dim lPasteAllowed As Boolean
         Dim lCopyData As String
         Dim lDataPresent As Boolean
 
@@ -990,7 +990,7 @@ Partial Friend Class SelUIDialogForm
         tbiSelOffset.Enabled = lVarOffsetPossible
 
         'Set paste enable property
-        lSaveFavoriteAllowed = False
+        lPasteAllowed = False
         ' The clipboard is read on every refresh. This is why the context menu popup calls this
         ' method: paste state follows clipboard changes made outside the dialog.
         lCopyData = GetClipboardData()
@@ -1000,7 +1000,7 @@ Partial Friend Class SelUIDialogForm
         ' support, all three are disabled.
         If SELCapabilities.isEHP1 AndAlso Me.Controller.Context.ValueSource.SupportsValidations <> SELTSupport.None Then
             If lCopyData IsNot Nothing AndAlso Not lCopyData.Equals(String.Empty) Then
-                lSaveFavoriteAllowed = True
+                lPasteAllowed = True
             End If
             If lSelectedItems IsNot Nothing AndAlso lSelectedItems.Count > 0 Then
                 lDataPresent = True
@@ -1033,7 +1033,7 @@ Partial Friend Class SelUIDialogForm
                 If SELCapabilities.isEHP1 Then
                     cxmMenu.MenuItems(10).Enabled = lDataPresent
                     cxmMenu.MenuItems(11).Enabled = lDataPresent
-                    cxmMenu.MenuItems(12).Enabled = lSaveFavoriteAllowed
+                    cxmMenu.MenuItems(12).Enabled = lPasteAllowed
                 End If
 
             Else   'Removes the exclude options from menu
@@ -1052,7 +1052,7 @@ Partial Friend Class SelUIDialogForm
                 If SELCapabilities.isEHP1 Then
                     cxmMenu.MenuItems(7).Enabled = lDataPresent
                     cxmMenu.MenuItems(8).Enabled = lDataPresent
-                    cxmMenu.MenuItems(9).Enabled = lSaveFavoriteAllowed
+                    cxmMenu.MenuItems(9).Enabled = lPasteAllowed
                 End If
 
             End If
@@ -1379,7 +1379,7 @@ Partial Friend Class SelUIDialogForm
     End Sub
 
     Private Sub DoInitialLayout()
-        Dim lSavLeft As AnchorStyles
+        Dim lSavTop As AnchorStyles
         Dim lSavMiddle As AnchorStyles
         Dim lSavTopLeft As AnchorStyles
         Dim lSavMiddleLeft As AnchorStyles
@@ -1388,7 +1388,7 @@ Partial Friend Class SelUIDialogForm
 
         ' Set anchors to "Top\Left" before width settings
         mProgrammaticResize = True
-        lSavLeft = Me.pnlAreaTop.Anchor
+        lSavTop = Me.pnlAreaTop.Anchor
         lSavMiddle = Me.pnlAreaMiddle.Anchor
         lSavTopLeft = Me.pnlAreaTopLeft.Anchor
         lSavMiddleLeft = Me.pnlAreaMiddleLeft.Anchor
@@ -1431,7 +1431,7 @@ Partial Friend Class SelUIDialogForm
         Me.Width = pnlAreaTop.Width + SelUILayout.FormRightBorderPadding
 
         ' reset anchors to original values after width init
-        Me.pnlAreaTop.Anchor = lSavLeft
+        Me.pnlAreaTop.Anchor = lSavTop
         Me.pnlAreaMiddle.Anchor = lSavMiddle
         Me.pnlAreaTopLeft.Anchor = lSavTopLeft
         Me.pnlAreaMiddleLeft.Anchor = lSavMiddleLeft
