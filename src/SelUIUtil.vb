@@ -269,16 +269,16 @@ Public Class SelUIUtil
                 lSelType = SelUISelectionType.FixParentNode OrElse _
                 lSelType = SelUISelectionType.VariableNode Then
             ' Bug 1235162
-            Dim k As String
-            Dim t As String
-            k = GetVarHierExt(iSelValue)
-            t = GetVarHierText(iSelValue)
+            Dim lHierKey As String
+            Dim lHierText As String
+            lHierKey = GetVarHierExt(iSelValue)
+            lHierText = GetVarHierText(iSelValue)
 
             ' Example: key "1000" with hierarchy key "H1" gives "1000 ( H1 ) ". An empty hierarchy
             ' key leaves key and text unchanged.
-            If Trim(k) <> "" Then    ' Atleast Hier Name is filled
-                lKey = lKey & " ( " & k & " ) "
-                lText = lText & " ( " & t & " ) "
+            If Trim(lHierKey) <> "" Then    ' Atleast Hier Name is filled
+                lKey = lKey & " ( " & lHierKey & " ) "
+                lText = lText & " ( " & lHierText & " ) "
             End If
 
         End If
@@ -421,9 +421,9 @@ Public Class SelUIUtil
         lValue.HierNameFlag = SELTLowHighFlag.Value
         lValue.HierName = iHierarchy.TechName
 
-        Dim ltemp As String = iHierarchy.DisplayText
-        If ltemp IsNot Nothing AndAlso Trim(ltemp) <> String.Empty Then
-            lValue.HierText = ltemp
+        Dim lDisplayText As String = iHierarchy.DisplayText
+        If lDisplayText IsNot Nothing AndAlso Trim(lDisplayText) <> String.Empty Then
+            lValue.HierText = lDisplayText
         Else
             ' Falls back to the technical name when the display text is blank.
             lValue.HierText = iHierarchy.TechName
