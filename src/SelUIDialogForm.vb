@@ -14,7 +14,7 @@ Partial Friend Class SelUIDialogForm
     ''' </summary>
     Private Const WM_SHOWWINDOW As Integer = 24
 
-    Private m_loaded As Boolean = False
+    Private mLoaded As Boolean = False
 
     ''' <summary>
     ''' Almost every handler reads mController, so Controller must be set before the form is shown.
@@ -58,7 +58,7 @@ Partial Friend Class SelUIDialogForm
             mController = value
             ' Before load, initialisation waits for Load or the first WM_SHOWWINDOW. After load, a
             ' new controller rebuilds tools, layout and menu at once.
-            If m_loaded Then Me.InitFromController()
+            If mLoaded Then Me.InitFromController()
         End Set
     End Property
 
@@ -172,10 +172,10 @@ Partial Friend Class SelUIDialogForm
 
         'If the calling thread had different thread than creating thread then create an object of delegate and then invoke 
         If Me.btnOK.InvokeRequired Then
-            Dim d As New delLongFetchIntiatedCallback(AddressOf Me.mToolSingleValues_LongFetchIntiated)
+            Dim lCallback As New delLongFetchIntiatedCallback(AddressOf Me.mToolSingleValues_LongFetchIntiated)
             ' Invoke blocks until the UI thread has run this same handler, which then takes the
             ' Else branch.
-            Me.Invoke(d, New Object() {})
+            Me.Invoke(lCallback, New Object() {})
         Else
             ' OK stays disabled and the cursor busy until LongFetchCompleted, so the dialog cannot
             ' be confirmed mid-fetch.
@@ -189,8 +189,8 @@ Partial Friend Class SelUIDialogForm
 
     Private Sub mToolSingleValues_LongFetchCompleted() Handles mToolSingleValues.LongFetchCompleted
         If Me.btnOK.InvokeRequired Then
-            Dim d As New delLongFetchCompletedCallback(AddressOf Me.mToolSingleValues_LongFetchCompleted)
-            Me.Invoke(d, New Object() {})
+            Dim lCallback As New delLongFetchCompletedCallback(AddressOf Me.mToolSingleValues_LongFetchCompleted)
+            Me.Invoke(lCallback, New Object() {})
         Else
             Me.btnOK.Enabled = True
             Cursor = SelUIUtil.DisplayDefault()
@@ -204,7 +204,7 @@ Partial Friend Class SelUIDialogForm
     Private Sub SelUIDialogForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Me.InitFromController()
-        m_loaded = True
+        mLoaded = True
 
     End Sub
 
@@ -1742,7 +1742,7 @@ Partial Friend Class SelUIDialogForm
     End Sub
 
     ''' <summary>
-    ''' The first WM_SHOWWINDOW runs InitFromController unless m_loaded is already set, then sets
+    ''' The first WM_SHOWWINDOW runs InitFromController unless mLoaded is already set, then sets
     ''' the flag so later messages skip it. The base WndProc still runs for every message.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -1750,12 +1750,12 @@ Partial Friend Class SelUIDialogForm
         ' ON Windows XP SP2 and .NET Framework 1.1, Form_Load event has issues which is handled here
         ' Add requested dialog data      
         If m.Msg = WM_SHOWWINDOW Then
-            If Not m_loaded Then
+            If Not mLoaded Then
                 ' .... window initializing....                      
                 InitFromController()
 
                 'set the loadedFlag
-                m_loaded = True
+                mLoaded = True
             End If
         End If
 
