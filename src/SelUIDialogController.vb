@@ -347,18 +347,18 @@ Friend Class SelUIDialogController
     ''' when every dialog is cancelled.
     ''' </summary>
     Friend Sub SelectVariableOffset(ByVal pSelItem As ISelUISelectionItem)
-        Dim iSelValue As ISelFullSelectedValue = pSelItem.Tag
-        If iSelValue.LowFlag = SELTLowHighFlag.VariablesSelection AndAlso iSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectLowOffSet(iSelValue)
-            SelectHighOffSet(iSelValue)
-        ElseIf iSelValue.LowFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectLowOffSet(iSelValue)
-        ElseIf iSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectHighOffSet(iSelValue)
+        Dim lSelValue As ISelFullSelectedValue = pSelItem.Tag
+        If lSelValue.LowFlag = SELTLowHighFlag.VariablesSelection AndAlso lSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectLowOffSet(lSelValue)
+            SelectHighOffSet(lSelValue)
+        ElseIf lSelValue.LowFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectLowOffSet(lSelValue)
+        ElseIf lSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectHighOffSet(lSelValue)
         End If
         ' In Visual Basic a Nothing string equals "", so a missing shift counts as no offset
         ' here.
-        If Not (iSelValue.ShiftLow = "" AndAlso iSelValue.ShiftHigh = "") Then
+        If Not (lSelValue.ShiftLow = "" AndAlso lSelValue.ShiftHigh = "") Then
             pSelItem.HasOffset = True
             SelUIUtil.GetOffsetText(pSelItem, Me.Context.SelectionObject.UseConcatenatedValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
         End If

@@ -17,16 +17,16 @@ Partial Public Class SelUIHierarchySelector
 #Region "Properties"
 
     Public Function ShowSelector() As Boolean Implements ISelSelector.ShowSelector
-        Dim Result As Boolean = False
+        Dim lResult As Boolean = False
         Me.pSelHierDialog.SelectorContext = pContext
         Me.pSelHierDialog.Selections = pSelections
         If Me.pSelHierDialog.ShowDialog = DialogResult.OK Then
-            Result = True
+            lResult = True
         End If
         ' This clears the stored selections and the dialog's context after every showing. A second
         ' ShowSelector without a new Selections assignment passes Nothing to the dialog.
         Me.Dispose()
-        Return Result
+        Return lResult
     End Function
 
 
