@@ -32,8 +32,7 @@ Partial Public Class SelUIDialog
         ChangeSelections()
         ' The controller is created last, so it receives a context that already has its settings
         ' and selector type.
-        Dim lController As New SelUIDialogController(mContext)
-        Me.mDialogForm.Controller = lController
+        Me.mDialogForm.Controller = New SelUIDialogController(mContext)
 
     End Sub
 

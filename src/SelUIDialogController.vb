@@ -438,7 +438,6 @@ Friend Class SelUIDialogController
     ''' </summary>
     Private Sub CreateTools()
 
-        Dim lTool As SelUITool
         mTools = New SelUITools
 
         If mContext.SelectionObject.AllowHistory Then
@@ -457,8 +456,7 @@ Friend Class SelUIDialogController
 
         If (mContext.SelectionObject.ValueMultiplicity > 0 Or mContext.SelectionObject.HierMultiplicity > 0) _
             AndAlso mContext.SelectionObject.AllowValues Then
-            lTool = New SelUITool(SelUIToolType.SingleValues, SELTexts.SingleValues)
-            mTools.Add(lTool)
+            mTools.Add(New SelUITool(SelUIToolType.SingleValues, SELTexts.SingleValues))
         End If
 
         If mContext.SelectionObject.RangeMultiplicity > 0 Then

@@ -461,8 +461,7 @@ Partial Friend Class SelUIDialogForm
 
     Private Sub OnToolChanged()
         ' The combo holds the SelUITool objects added by AddTools.
-        Dim lTool As SelUITool = CType(cmbTools.SelectedItem, SelUITool)
-        mController.CurrentTool = lTool
+        mController.CurrentTool = CType(cmbTools.SelectedItem, SelUITool)
     End Sub
 
     Private Sub OnUserFormResize()
