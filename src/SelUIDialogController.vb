@@ -128,14 +128,14 @@ Friend Class SelUIDialogController
             If pSelectionItems.Count Then
                 For Each lItem As ISelUISelectionItem In pSelectionItems
                     lItem.IsExcluded = pExclude
-                    Dim tSignType As SELTSignType
+                    Dim lSignType As SELTSignType
                     If pExclude Then
-                        tSignType = SELTSignType.Excluding
+                        lSignType = SELTSignType.Excluding
                     Else
-                        tSignType = SELTSignType.Including
+                        lSignType = SELTSignType.Including
                     End If
                     ' The sign is stored in its ABAP form on the selected value.
-                    CType(CType(lItem.Tag, ISelFullSelectedValue), ISelSelectedValue).ValueSign = SELConvert.ToAbap(tSignType)
+                    CType(lItem.Tag, ISelFullSelectedValue).ValueSign = SELConvert.ToAbap(lSignType)
                 Next
                 RaiseEvent SelectionChanged()
             End If
@@ -163,17 +163,17 @@ Friend Class SelUIDialogController
             If Not .SelectionObject.AllowVariables Or .ValueSource.SupportsVariables = SELTSupport.No Then
                 Return Nothing
             End If
-            Dim tVS As ISelGetMetaData
+            Dim lVs As ISelGetMetaData
             ' Any support level other than No or Only falls back to the default value source.
             If .ValueSource.SupportsVariables = SELTSupport.Only Then
-                tVS = .ValueSource
+                lVs = .ValueSource
             Else
-                tVS = SelUIUtil.DefaultValueSource 'when VS does not support varaibles the default VS needs to support it
+                lVs = SelUIUtil.DefaultValueSource 'when VS does not support varaibles the default VS needs to support it
             End If
-            If tVS.Variables Is Nothing Then
-                tVS.LoadVariables(.SelectionObject)
+            If lVs.Variables Is Nothing Then
+                lVs.LoadVariables(.SelectionObject)
             End If
-            Return tVS.Variables
+            Return lVs.Variables
         End With
     End Function
 
@@ -203,12 +203,12 @@ Friend Class SelUIDialogController
 
                 For Each lItem As SelUISelectionItem In pSelection
 
-                    Dim tFullValue As ISelFullSelectedValue = CType(lItem.Tag, ISelFullSelectedValue)
+                    Dim lFullValue As ISelFullSelectedValue = CType(lItem.Tag, ISelFullSelectedValue)
 
                     ' The shared conversion mode is set to this context's mode before every
                     ' conversion.
                     SELConvert.executionMode = Me.Context.ExecutionMode
-                    lValue = SELConvert.ToPersonalValue(tFullValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
+                    lValue = SELConvert.ToPersonalValue(lFullValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
 
                     If lValue IsNot Nothing Then
                         If Not lVs.History.Contains(lValue.Key) Then
@@ -347,18 +347,18 @@ Friend Class SelUIDialogController
     ''' when every dialog is cancelled.
     ''' </summary>
     Friend Sub SelectVariableOffset(ByVal pSelItem As ISelUISelectionItem)
-        Dim iSelValue As ISelFullSelectedValue = pSelItem.Tag
-        If iSelValue.LowFlag = SELTLowHighFlag.VariablesSelection AndAlso iSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectLowOffSet(iSelValue)
-            SelectHighOffSet(iSelValue)
-        ElseIf iSelValue.LowFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectLowOffSet(iSelValue)
-        ElseIf iSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
-            SelectHighOffSet(iSelValue)
+        Dim lSelValue As ISelFullSelectedValue = pSelItem.Tag
+        If lSelValue.LowFlag = SELTLowHighFlag.VariablesSelection AndAlso lSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectLowOffSet(lSelValue)
+            SelectHighOffSet(lSelValue)
+        ElseIf lSelValue.LowFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectLowOffSet(lSelValue)
+        ElseIf lSelValue.HighFlag = SELTLowHighFlag.VariablesSelection Then
+            SelectHighOffSet(lSelValue)
         End If
         ' In Visual Basic a Nothing string equals "", so a missing shift counts as no offset
         ' here.
-        If Not (iSelValue.ShiftLow = "" AndAlso iSelValue.ShiftHigh = "") Then
+        If Not (lSelValue.ShiftLow = "" AndAlso lSelValue.ShiftHigh = "") Then
             pSelItem.HasOffset = True
             SelUIUtil.GetOffsetText(pSelItem, Me.Context.SelectionObject.UseConcatenatedValue, Me.Context.SelectionObject.IsCompoundCharacteristic)
         End If
@@ -438,7 +438,6 @@ Friend Class SelUIDialogController
     ''' </summary>
     Private Sub CreateTools()
 
-        Dim lTool As SelUITool
         mTools = New SelUITools
 
         If mContext.SelectionObject.AllowHistory Then
@@ -456,9 +455,8 @@ Friend Class SelUIDialogController
         End If
 
         If (mContext.SelectionObject.ValueMultiplicity > 0 Or mContext.SelectionObject.HierMultiplicity > 0) _
-            AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
-            lTool = New SelUITool(SelUIToolType.SingleValues, SELTexts.SingleValues)
-            mTools.Add(lTool)
+            AndAlso mContext.SelectionObject.AllowValues Then
+            mTools.Add(New SelUITool(SelUIToolType.SingleValues, SELTexts.SingleValues))
         End If
 
         If mContext.SelectionObject.RangeMultiplicity > 0 Then
@@ -498,9 +496,9 @@ Friend Class SelUIDialogController
                 If mContext.SelectionObject.AllowHistory And Not SelUIUtil.IsActiveANA_DFT_SEL_SCR_SV Then
                     mCurrentTool = mTools.Item(SelUIToolType.History)
                 ElseIf (mContext.SelectionObject.ValueMultiplicity > 0 OrElse mContext.SelectionObject.HierMultiplicity > 0) _
-                    AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
+                    AndAlso mContext.SelectionObject.AllowValues Then
                     mCurrentTool = mTools.Item(SelUIToolType.SingleValues)
-                ElseIf mContext.SelectionObject.RangeMultiplicity > 0 AndAlso CType(mContext.SelectionObject, ISelAttribute).AllowValues Then
+                ElseIf mContext.SelectionObject.RangeMultiplicity > 0 AndAlso mContext.SelectionObject.AllowValues Then
                     mCurrentTool = mTools.Item(SelUIToolType.ValueRanges)
                 Else
                     SelectCurrentTool(SELTStartMode.Standard)
@@ -548,7 +546,7 @@ Friend Class SelUIDialogController
     End Sub
 
     Private Sub InitExclude()
-        mAllowExclude = CType(mContext.SelectionObject, ISelAttribute).AllowExcludeOption
+        mAllowExclude = mContext.SelectionObject.AllowExcludeOption
     End Sub
 
     ''' <summary>
@@ -556,9 +554,9 @@ Friend Class SelUIDialogController
     ''' attribute's own presentation type. The mode can still end as Default.
     ''' </summary>
     Private Sub InitDisplayMode()
-        mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).UserSetPresentationType)
+        mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.SelectionObject.UserSetPresentationType)
         If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.DisplayFormat)
-        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(CType(mContext.SelectionObject, ISelAttribute).PresentationType)
+        If mDisplayMode = SelUIDisplayMode.Default Then mDisplayMode = SelUIUtil.ToUIDisplayMode(mContext.SelectionObject.PresentationType)
     End Sub
 
     Private Sub SetCurrentTool(ByVal pTool As SelUITool)

@@ -14,7 +14,7 @@ Partial Friend Class SelUIDialogForm
     ''' </summary>
     Private Const WM_SHOWWINDOW As Integer = 24
 
-    Private m_loaded As Boolean = False
+    Private mLoaded As Boolean = False
 
     ''' <summary>
     ''' Almost every handler reads mController, so Controller must be set before the form is shown.
@@ -58,7 +58,7 @@ Partial Friend Class SelUIDialogForm
             mController = value
             ' Before load, initialisation waits for Load or the first WM_SHOWWINDOW. After load, a
             ' new controller rebuilds tools, layout and menu at once.
-            If m_loaded Then Me.InitFromController()
+            If mLoaded Then Me.InitFromController()
         End Set
     End Property
 
@@ -172,10 +172,10 @@ Partial Friend Class SelUIDialogForm
 
         'If the calling thread had different thread than creating thread then create an object of delegate and then invoke 
         If Me.btnOK.InvokeRequired Then
-            Dim d As New delLongFetchIntiatedCallback(AddressOf Me.mToolSingleValues_LongFetchIntiated)
+            Dim lCallback As New delLongFetchIntiatedCallback(AddressOf Me.mToolSingleValues_LongFetchIntiated)
             ' Invoke blocks until the UI thread has run this same handler, which then takes the
             ' Else branch.
-            Me.Invoke(d, New Object() {})
+            Me.Invoke(lCallback, New Object() {})
         Else
             ' OK stays disabled and the cursor busy until LongFetchCompleted, so the dialog cannot
             ' be confirmed mid-fetch.
@@ -189,8 +189,8 @@ Partial Friend Class SelUIDialogForm
 
     Private Sub mToolSingleValues_LongFetchCompleted() Handles mToolSingleValues.LongFetchCompleted
         If Me.btnOK.InvokeRequired Then
-            Dim d As New delLongFetchCompletedCallback(AddressOf Me.mToolSingleValues_LongFetchCompleted)
-            Me.Invoke(d, New Object() {})
+            Dim lCallback As New delLongFetchCompletedCallback(AddressOf Me.mToolSingleValues_LongFetchCompleted)
+            Me.Invoke(lCallback, New Object() {})
         Else
             Me.btnOK.Enabled = True
             Cursor = SelUIUtil.DisplayDefault()
@@ -204,7 +204,7 @@ Partial Friend Class SelUIDialogForm
     Private Sub SelUIDialogForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Me.InitFromController()
-        m_loaded = True
+        mLoaded = True
 
     End Sub
 
@@ -461,8 +461,7 @@ Partial Friend Class SelUIDialogForm
 
     Private Sub OnToolChanged()
         ' The combo holds the SelUITool objects added by AddTools.
-        Dim lTool As SelUITool = CType(cmbTools.SelectedItem, SelUITool)
-        mController.CurrentTool = lTool
+        mController.CurrentTool = CType(cmbTools.SelectedItem, SelUITool)
     End Sub
 
     Private Sub OnUserFormResize()
@@ -477,11 +476,11 @@ Partial Friend Class SelUIDialogForm
         If mExpanded Then
             ' Expanded always resets to an even split whatever the ratio. A form width of 800
             ' gives a left width of (800 - 8) / 2 = 396.
-            HRealignFromNewLeftWidth(CShort((CDbl(Me.Width - 8) / 2.0)))
+            HRealignFromNewLeftWidth(CShort((CDbl(Me.Width - SelUILayout.FormRightBorderPadding) / 2.0)))
         Else
             ' Collapsed keeps the measured ratio: a form width of 600 with ratio 1 gives a left
             ' width of 592. The result must fit in a Short.
-            HRealignFromNewLeftWidth(CShort(CDbl(Me.Width - 8) * mLastLeftRightRatio))
+            HRealignFromNewLeftWidth(CShort(CDbl(Me.Width - SelUILayout.FormRightBorderPadding) * mLastLeftRightRatio))
         End If
     End Sub
 
@@ -892,7 +891,7 @@ Partial Friend Class SelUIDialogForm
         Dim lVarOffsetPossible As Boolean
         Dim lMenuItemEnable As Boolean = False
         Dim lDownloadAllowed As Boolean
-        Dim lSaveFavoriteAllowed As Boolean
+        Dim lPasteAllowed As Boolean
         Dim lCopyData As String
         Dim lDataPresent As Boolean
 
@@ -990,7 +989,7 @@ Partial Friend Class SelUIDialogForm
         tbiSelOffset.Enabled = lVarOffsetPossible
 
         'Set paste enable property
-        lSaveFavoriteAllowed = False
+        lPasteAllowed = False
         ' The clipboard is read on every refresh. This is why the context menu popup calls this
         ' method: paste state follows clipboard changes made outside the dialog.
         lCopyData = GetClipboardData()
@@ -1000,7 +999,7 @@ Partial Friend Class SelUIDialogForm
         ' support, all three are disabled.
         If SELCapabilities.isEHP1 AndAlso Me.Controller.Context.ValueSource.SupportsValidations <> SELTSupport.None Then
             If lCopyData IsNot Nothing AndAlso Not lCopyData.Equals(String.Empty) Then
-                lSaveFavoriteAllowed = True
+                lPasteAllowed = True
             End If
             If lSelectedItems IsNot Nothing AndAlso lSelectedItems.Count > 0 Then
                 lDataPresent = True
@@ -1033,7 +1032,7 @@ Partial Friend Class SelUIDialogForm
                 If SELCapabilities.isEHP1 Then
                     cxmMenu.MenuItems(10).Enabled = lDataPresent
                     cxmMenu.MenuItems(11).Enabled = lDataPresent
-                    cxmMenu.MenuItems(12).Enabled = lSaveFavoriteAllowed
+                    cxmMenu.MenuItems(12).Enabled = lPasteAllowed
                 End If
 
             Else   'Removes the exclude options from menu
@@ -1052,7 +1051,7 @@ Partial Friend Class SelUIDialogForm
                 If SELCapabilities.isEHP1 Then
                     cxmMenu.MenuItems(7).Enabled = lDataPresent
                     cxmMenu.MenuItems(8).Enabled = lDataPresent
-                    cxmMenu.MenuItems(9).Enabled = lSaveFavoriteAllowed
+                    cxmMenu.MenuItems(9).Enabled = lPasteAllowed
                 End If
 
             End If
@@ -1164,7 +1163,7 @@ Partial Friend Class SelUIDialogForm
         ' The right panel takes what is left after the left panel, the same 8 that DoInitialLayout
         ' adds to the form width, and 2 more. A form width of 598 with a left width of 290 gives a
         ' right width of 298.
-        pnlAreaTopRight.Width = Me.Width - pnlAreaTopLeft.Width - 8 - 2
+        pnlAreaTopRight.Width = Me.Width - pnlAreaTopLeft.Width - SelUILayout.FormRightBorderPadding - 2
         HCascadePanelRealignFromTop(False)
     End Sub
 
@@ -1222,17 +1221,17 @@ Partial Friend Class SelUIDialogForm
         Dim lSubMenu1 As MenuItem = New MenuItem(SELTexts.IncludeSelections, New EventHandler(AddressOf tbiSelInclude_Click))
         Dim lSubMenu2 As MenuItem = New MenuItem(SELTexts.ExcludeSelections, New EventHandler(AddressOf tbiSelExclude_Click))
 
-        Dim lSubMenu_3 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorAfterExclude As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu3 As MenuItem = New MenuItem(SELTexts.SaveSelections, New EventHandler(AddressOf tbiSelSave_Click))
 
-        Dim lSubMenu_4 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeDownload As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu4 As MenuItem = New MenuItem(SELTexts.DownloadSelections, New EventHandler(AddressOf tbiDownLoad_Click))
         Dim lSubMenu5 As MenuItem = New MenuItem(SELTexts.UploadSelections, New EventHandler(AddressOf tbiUpload_Click))
 
-        Dim lSubMenu_6 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeOffset As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu6 As MenuItem = New MenuItem(SELTexts.SetVariableOffset, New EventHandler(AddressOf tbiSelOffset_Click))
 
-        Dim lSubMenu_7 As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
+        Dim lSeparatorBeforeCut As MenuItem = New MenuItem(CONTEXT_MENU_SEPARATOR)
         Dim lSubMenu7 As MenuItem = New MenuItem(SELTexts.Cut, New EventHandler(AddressOf menuCut_Click))
         Dim lSubMenu8 As MenuItem = New MenuItem(SELTexts.Copy, New EventHandler(AddressOf menuCopy_Click))
         Dim lSubMenu9 As MenuItem = New MenuItem(SELTexts.Paste, New EventHandler(AddressOf menuPaste_Click))
@@ -1243,19 +1242,19 @@ Partial Friend Class SelUIDialogForm
         If mController.AllowExclude() Then
             cxmMenu.MenuItems.Add(lSubMenu1)
             cxmMenu.MenuItems.Add(lSubMenu2)
-            cxmMenu.MenuItems.Add(lSubMenu_3)
+            cxmMenu.MenuItems.Add(lSeparatorAfterExclude)
         End If
 
         cxmMenu.MenuItems.Add(lSubMenu3)
-        cxmMenu.MenuItems.Add(lSubMenu_4)
+        cxmMenu.MenuItems.Add(lSeparatorBeforeDownload)
         cxmMenu.MenuItems.Add(lSubMenu4)
         cxmMenu.MenuItems.Add(lSubMenu5)
-        cxmMenu.MenuItems.Add(lSubMenu_6)
+        cxmMenu.MenuItems.Add(lSeparatorBeforeOffset)
         cxmMenu.MenuItems.Add(lSubMenu6)
 
         ' Cut, copy and paste exist only with EHP1.
         If SELCapabilities.isEHP1 Then
-            cxmMenu.MenuItems.Add(lSubMenu_7)
+            cxmMenu.MenuItems.Add(lSeparatorBeforeCut)
             cxmMenu.MenuItems.Add(lSubMenu7)
             cxmMenu.MenuItems.Add(lSubMenu8)
             cxmMenu.MenuItems.Add(lSubMenu9)
@@ -1379,7 +1378,7 @@ Partial Friend Class SelUIDialogForm
     End Sub
 
     Private Sub DoInitialLayout()
-        Dim lSavLeft As AnchorStyles
+        Dim lSavTop As AnchorStyles
         Dim lSavMiddle As AnchorStyles
         Dim lSavTopLeft As AnchorStyles
         Dim lSavMiddleLeft As AnchorStyles
@@ -1388,7 +1387,7 @@ Partial Friend Class SelUIDialogForm
 
         ' Set anchors to "Top\Left" before width settings
         mProgrammaticResize = True
-        lSavLeft = Me.pnlAreaTop.Anchor
+        lSavTop = Me.pnlAreaTop.Anchor
         lSavMiddle = Me.pnlAreaMiddle.Anchor
         lSavTopLeft = Me.pnlAreaTopLeft.Anchor
         lSavMiddleLeft = Me.pnlAreaMiddleLeft.Anchor
@@ -1407,18 +1406,18 @@ Partial Friend Class SelUIDialogForm
         If mExpanded = True Then
             ' Expanded: left 290, right 300, minimum 595 x 350. Collapsed: left 350, right 0,
             ' minimum 350 x 350.
-            pnlAreaTopLeft.Width = 290
-            pnlAreaTopRight.Width = 300
+            pnlAreaTopLeft.Width = SelUILayout.LeftAreaInitialWidthExpanded
+            pnlAreaTopRight.Width = SelUILayout.RightAreaInitialWidthExpanded
             ' MinimumSize is set before Me.Width. When collapsing, the minimum drops to 350 first;
             ' otherwise the 358 width below would be pushed back up to the old 595 minimum.
-            MinimumSize = New System.Drawing.Size(595, 350)
+            MinimumSize = New System.Drawing.Size(SelUILayout.FormMinWidthExpanded, SelUILayout.FormMinHeight)
         Else
             ' Hidden before it shrinks to nothing, or Mono takes the zero width for the new anchor
             ' distances of the selection pane's controls, which then outgrow it once expanded.
             Me.pnlAreaMiddleRight.Visible = False
-            pnlAreaTopLeft.Width = 350
+            pnlAreaTopLeft.Width = SelUILayout.LeftAreaInitialWidthSimple
             pnlAreaTopRight.Width = 0
-            MinimumSize = New System.Drawing.Size(350, 350)
+            MinimumSize = New System.Drawing.Size(SelUILayout.FormMinWidthSimple, SelUILayout.FormMinHeight)
         End If
 
         ' Panel positions are derived, not stored. The right panel starts where the left one ends,
@@ -1428,10 +1427,10 @@ Partial Friend Class SelUIDialogForm
         pnlAreaTop.Width = pnlAreaTopRight.Left + pnlAreaTopRight.Width
         HCascadePanelRealignFromTop(True)
         ' This 8 is the same margin that OnUserFormResize and HRealignFromNewLeftWidth subtract.
-        Me.Width = pnlAreaTop.Width + 8
+        Me.Width = pnlAreaTop.Width + SelUILayout.FormRightBorderPadding
 
         ' reset anchors to original values after width init
-        Me.pnlAreaTop.Anchor = lSavLeft
+        Me.pnlAreaTop.Anchor = lSavTop
         Me.pnlAreaMiddle.Anchor = lSavMiddle
         Me.pnlAreaTopLeft.Anchor = lSavTopLeft
         Me.pnlAreaMiddleLeft.Anchor = lSavMiddleLeft
@@ -1742,7 +1741,7 @@ Partial Friend Class SelUIDialogForm
     End Sub
 
     ''' <summary>
-    ''' The first WM_SHOWWINDOW runs InitFromController unless m_loaded is already set, then sets
+    ''' The first WM_SHOWWINDOW runs InitFromController unless mLoaded is already set, then sets
     ''' the flag so later messages skip it. The base WndProc still runs for every message.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -1750,12 +1749,12 @@ Partial Friend Class SelUIDialogForm
         ' ON Windows XP SP2 and .NET Framework 1.1, Form_Load event has issues which is handled here
         ' Add requested dialog data      
         If m.Msg = WM_SHOWWINDOW Then
-            If Not m_loaded Then
+            If Not mLoaded Then
                 ' .... window initializing....                      
                 InitFromController()
 
                 'set the loadedFlag
-                m_loaded = True
+                mLoaded = True
             End If
         End If
 

@@ -269,16 +269,16 @@ Public Class SelUIUtil
                 lSelType = SelUISelectionType.FixParentNode OrElse _
                 lSelType = SelUISelectionType.VariableNode Then
             ' Bug 1235162
-            Dim k As String
-            Dim t As String
-            k = GetVarHierExt(iSelValue)
-            t = GetVarHierText(iSelValue)
+            Dim lHierKey As String
+            Dim lHierText As String
+            lHierKey = GetVarHierExt(iSelValue)
+            lHierText = GetVarHierText(iSelValue)
 
             ' Example: key "1000" with hierarchy key "H1" gives "1000 ( H1 ) ". An empty hierarchy
             ' key leaves key and text unchanged.
-            If Trim(k) <> "" Then    ' Atleast Hier Name is filled
-                lKey = lKey & " ( " & k & " ) "
-                lText = lText & " ( " & t & " ) "
+            If Trim(lHierKey) <> "" Then    ' Atleast Hier Name is filled
+                lKey = lKey & " ( " & lHierKey & " ) "
+                lText = lText & " ( " & lHierText & " ) "
             End If
 
         End If
@@ -421,9 +421,9 @@ Public Class SelUIUtil
         lValue.HierNameFlag = SELTLowHighFlag.Value
         lValue.HierName = iHierarchy.TechName
 
-        Dim ltemp As String = iHierarchy.DisplayText
-        If ltemp IsNot Nothing AndAlso Trim(ltemp) <> String.Empty Then
-            lValue.HierText = ltemp
+        Dim lDisplayText As String = iHierarchy.DisplayText
+        If lDisplayText IsNot Nothing AndAlso Trim(lDisplayText) <> String.Empty Then
+            lValue.HierText = lDisplayText
         Else
             ' Falls back to the technical name when the display text is blank.
             lValue.HierText = iHierarchy.TechName
@@ -1048,7 +1048,7 @@ Public Class SelUIUtil
         Else
             ' With variables but no values, only variable conditions are built, from the value
             ' multiplicity.
-            If Not CType(iContext.SelectionObject, ISelAttribute).AllowValues Then
+            If Not iContext.SelectionObject.AllowValues Then
                 lToolType = SelUIToolType.SingleValues
                 lView = SelUIViewType.Variables
                 lMultiplicity = iContext.SelectionObject.ValueMultiplicity
@@ -1321,7 +1321,7 @@ Public Class SelUIUtil
         lContext.SelectionObject.ValueMultiplicity = SELTMultiplicity.Single
         lContext.SelectionObject.RangeMultiplicity = SELTMultiplicity.NoVB
         lContext.SelectionObject.HierMultiplicity = SELTMultiplicity.NoVB
-        CType(lContext.SelectionObject, ISelAttribute).AllowValueHelp = iAllowValueHelp
+        lContext.SelectionObject.AllowValueHelp = iAllowValueHelp
         lContext.SelectionObject.AllowSettings = iInfoObject.AllowSettings
         lContext.SelectionObject.AllowRestrictions = iInfoObject.AllowRestrictions
         lContext.SelectionObject.SelectionConditions = iInfoObject.SelectionConditions
@@ -1352,7 +1352,7 @@ Public Class SelUIUtil
         Dim lVariables As ISelVariables
 
         ' Results go into a new collection; iAllVariables is not changed.
-        lVariables = CType(iAllVariables.CreateVariables(), Global.com.sap.bi.et.selector.api.ISelVariables)
+        lVariables = iAllVariables.CreateVariables()
 
         If iOnlyDateVariables Then
             ' Automatic collects Input variables first, then Processing ones.
