@@ -60,8 +60,8 @@ Public Class SelUICtrlCalendarView
         With Me.gbFrame
             ' Centering uses the calendar's size only; a 256 by 256 frame with a 203 by 145
             ' calendar gives top 56 and left 26, as Convert.ToInt16 rounds halves to even.
-            Me.pDateTimePicker.Top = Convert.ToInt16(CDbl(.Height - Me.pCalendar.Height) / 2)
-            Me.pDateTimePicker.Left = Convert.ToInt16(CDbl(.Width - Me.pCalendar.Width) / 2)
+            Me.pDateTimePicker.Top = Convert.ToInt16((.Height - Me.pCalendar.Height) / 2)
+            Me.pDateTimePicker.Left = Convert.ToInt16((.Width - Me.pCalendar.Width) / 2)
             Me.pCalendar.Top = Me.pDateTimePicker.Top + 22
             Me.pCalendar.Left = Me.pDateTimePicker.Left
         End With

@@ -134,7 +134,7 @@ Partial Public Class SelUICtrlTree
 
             ' Position is 1-based among the parent's children, e.g. a third child of five at
             ' level 2, expanded, reads "level 2 Sales opened 3 of 5".
-            Me.Text = BExTextPool.BWTextReport("RSR_BEXANALYZER_TEXT", "S06", "level &1 &2&3 &4 of &5", lSelectedNode.Level.ToString, lSelectedNode.Text, lSubMessage, (CInt(lSelectedNode.Parent.Nodes.IndexOf(lSelectedNode)) + 1).ToString, lSelectedNode.Parent.Nodes.Count.ToString())
+            Me.Text = BExTextPool.BWTextReport("RSR_BEXANALYZER_TEXT", "S06", "level &1 &2&3 &4 of &5", lSelectedNode.Level.ToString, lSelectedNode.Text, lSubMessage, (lSelectedNode.Parent.Nodes.IndexOf(lSelectedNode) + 1).ToString, lSelectedNode.Parent.Nodes.Count.ToString())
             ' Me.Text also feeds TreeAccessibleObject.Description, so the description always
             ' repeats the last announcement.
             lAccSelected.Name = Me.Text

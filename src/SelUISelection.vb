@@ -64,7 +64,7 @@ Public Class SelUISelection
     ''' </summary>
     Public Sub Remove(ByVal pSelectionItem As ISelUISelectionItem) Implements ISelUISelection.Remove
         For i As Integer = 0 To MyBase.Count - 1
-            If DirectCast(MyBase.List(i), ISelUISelectionItem) Is pSelectionItem Then
+            If MyBase.List(i) Is pSelectionItem Then
                 MyBase.List.RemoveAt(i)
                 ' Stops at the first match, so the loop never runs on after RemoveAt has shifted
                 ' the later indexes.

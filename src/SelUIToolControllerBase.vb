@@ -53,7 +53,7 @@ Friend MustInherit Class SelUIToolControllerBase
     With mContext.SelectionObject
       ' Multi-selection is allowed when any of the value, range or hierarchy multiplicities is
       ' multi. Or evaluates all three.
-      mAllowMultiSelection = CBool(.ValueMultiplicity = api.SELTMultiplicity.SELTMultiMultiplicity Or _
+      mAllowMultiSelection = (.ValueMultiplicity = api.SELTMultiplicity.SELTMultiMultiplicity Or _
                                    .RangeMultiplicity = api.SELTMultiplicity.SELTMultiMultiplicity Or _
                                    .HierMultiplicity = api.SELTMultiplicity.SELTMultiMultiplicity)
     End With
