@@ -218,9 +218,7 @@ Friend Class SelHierEntryComparer
     ''' Equal captions compare as 0 and ArrayList.Sort is not stable, so their order is not fixed.
     ''' </summary>
     Public Function CompareInternal(ByVal x As SelUIHierarchy, ByVal y As SelUIHierarchy) As Integer
-        Dim lTextX As String = x.Caption
-        Dim lTextY As String = y.Caption
-        Return StringComparer.CurrentCulture.Compare(lTextX, lTextY)
+        Return StringComparer.CurrentCulture.Compare(x.Caption, y.Caption)
     End Function
 #End Region
 End Class

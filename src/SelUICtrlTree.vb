@@ -95,10 +95,7 @@ Partial Public Class SelUICtrlTree
     Protected Overrides Sub OnBeforeSelect(ByVal e As Syncfusion.Windows.Forms.Tools.TreeViewAdvCancelableSelectionEventArgs)
         If (e.SelectedNodes IsNot Nothing) AndAlso (e.SelectedNodes.Count > 0) Then
 
-            Dim lSelectedNode As SelectedNodesCollection
-            lSelectedNode = e.SelectedNodes
-
-            UpdateAccessibilityInformation(lSelectedNode)
+            UpdateAccessibilityInformation(e.SelectedNodes)
 
         End If
 

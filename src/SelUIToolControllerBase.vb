@@ -168,8 +168,7 @@ Friend MustInherit Class SelUIToolControllerBase
     Public Sub Execute() Implements ISelThreadExecutable.Execute
       Try
         pController.OnThreadStarted()
-        Dim lReadParams As SelUIDataReadParams = pController.GetDataReadParamsForCurrentState
-        pController.GetDataAndNotifyUIIfNeeded(lReadParams)
+        pController.GetDataAndNotifyUIIfNeeded(pController.GetDataReadParamsForCurrentState)
         pController.OnThreadFinished()
       Catch ex As Threading.ThreadAbortException
         ' Cancels the abort from DisposeAll so the thread ends without rethrowing.
