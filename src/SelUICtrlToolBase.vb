@@ -12,7 +12,7 @@ Friend MustInherit Class SelUICtrlToolBase
 
 #Region "Events"
     Event ItemsDragDropped()
-    Event LongFetchIntiated()
+    Event LongFetchInitiated()
     Event LongFetchCompleted()
 #End Region
  
@@ -118,7 +118,7 @@ Friend MustInherit Class SelUICtrlToolBase
         RaiseEvent ItemsDragDropped()
     End Sub
     Protected Sub OnLongFetchInitiated()
-        RaiseEvent LongFetchIntiated()
+        RaiseEvent LongFetchInitiated()
     End Sub
     Protected Sub OnLongFetchCompleted()
         RaiseEvent LongFetchCompleted()

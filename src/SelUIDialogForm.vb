@@ -166,13 +166,13 @@ Partial Friend Class SelUIDialogForm
     End Sub
 
     'Creates a delegate
-    Private Delegate Sub delLongFetchIntiatedCallback()
+    Private Delegate Sub delLongFetchInitiatedCallback()
 
-    Private Sub mToolSingleValues_LongFetchIntiated() Handles mToolSingleValues.LongFetchIntiated
+    Private Sub mToolSingleValues_LongFetchInitiated() Handles mToolSingleValues.LongFetchInitiated
 
         'If the calling thread had different thread than creating thread then create an object of delegate and then invoke 
         If Me.btnOK.InvokeRequired Then
-            Dim d As New delLongFetchIntiatedCallback(AddressOf Me.mToolSingleValues_LongFetchIntiated)
+            Dim d As New delLongFetchInitiatedCallback(AddressOf Me.mToolSingleValues_LongFetchInitiated)
             ' Invoke blocks until the UI thread has run this same handler, which then takes the
             ' Else branch.
             Me.Invoke(d, New Object() {})
