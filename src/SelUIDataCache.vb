@@ -47,17 +47,17 @@ Friend Class SelUISearchReadParams
     Public SearchConditions As api.ISelHierSelectionConditions
     Public SearchHierarchy As SelUIHierarchy
     Public Function HashKey() As String
-        Dim iHashKey As String = String.Empty
+        Dim lHashKey As String = String.Empty
         If Not SearchConditions Is Nothing Then
-            For Each iCondition As api.ISelHierSelectionCondition In SearchConditions
+            For Each lCondition As api.ISelHierSelectionCondition In SearchConditions
                 ' Conditions are joined in enumeration order, so the same conditions in another
                 ' order give a different key.
-                iHashKey += iCondition.Key & ":" & iCondition.ParentNodeId & ":" & iCondition.PresentationFormat & ":"
+                lHashKey += lCondition.Key & ":" & lCondition.ParentNodeId & ":" & lCondition.PresentationFormat & ":"
             Next
         End If
         ' SearchHierarchy must be set; Nothing throws here.
-        iHashKey += SearchHierarchy.Name
-        Return iHashKey
+        lHashKey += SearchHierarchy.Name
+        Return lHashKey
     End Function
 End Class
 
@@ -65,18 +65,18 @@ Friend Class SelUINodesReadParams
     Public Hierarchy As SelUIHierarchy
     Public ParentNode As SelUITreeNode
     Public Function HashKey() As String
-        Dim iHashKey As String = Hierarchy.FullHierarchy.TechName
+        Dim lHashKey As String = Hierarchy.FullHierarchy.TechName
         ' A blank version or date adds nothing, so it gives the same key as a missing one.
         If Not Hierarchy.FullHierarchy.Version Is Nothing AndAlso Trim(Hierarchy.FullHierarchy.Version).Length > 0 Then
-            iHashKey += ":" & Hierarchy.FullHierarchy.Version
+            lHashKey += ":" & Hierarchy.FullHierarchy.Version
         End If
         If Not Hierarchy.FullHierarchy.DateTo Is Nothing AndAlso Trim(Hierarchy.FullHierarchy.DateTo).Length > 0 Then
-            iHashKey += ":" & Hierarchy.FullHierarchy.DateTo
+            lHashKey += ":" & Hierarchy.FullHierarchy.DateTo
         End If
         If Not ParentNode Is Nothing Then
-            iHashKey += ":" & ParentNode.NodeID
+            lHashKey += ":" & ParentNode.NodeID
         End If
-        Return iHashKey
+        Return lHashKey
     End Function
 End Class
 
