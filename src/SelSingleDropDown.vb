@@ -17,7 +17,7 @@ Public Class SelSingleDropDown
         InitializeComponent()
     End Sub
 
-    Private Sub pSelectionView_SelectedItemsChanged() Handles pSelectionView.SelectedRowsChanged
+    Private Sub pSelectionView_SelectedRowsChanged() Handles pSelectionView.SelectedRowsChanged
     End Sub
 
     Friend Overrides ReadOnly Property Selections() As API.ISelFullSelectedValues
