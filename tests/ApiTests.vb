@@ -20,7 +20,7 @@ Public Class SELConvertTests
         Dim lValue As New SelSelectionValue("DE", "DE")
         lValue.DisplayText = "Germany"
 
-        Dim lSelected As ISelFullSelectedValue = SELConvert.ToSelectedValue(lValue, CType(NewHierarchy(), ISelHierarchy), NewCharacteristic())
+        Dim lSelected As ISelFullSelectedValue = SELConvert.ToSelectedValue(lValue, NewHierarchy(), NewCharacteristic())
 
         Assert.Equal(SELTLowHighFlag.Value, lSelected.LowFlag)
         Assert.Equal("DE", lSelected.ValueLowExt)
@@ -49,7 +49,7 @@ Public Class SELConvertTests
         lNode.HasChildren = True
         lNode.DisplayText = "Europe"
 
-        Dim lSelected As ISelFullSelectedValue = SELConvert.ToSelectedValue(lNode, CType(NewHierarchy(), ISelHierarchy), NewCharacteristic())
+        Dim lSelected As ISelFullSelectedValue = SELConvert.ToSelectedValue(lNode, NewHierarchy(), NewCharacteristic())
 
         ' The hierarchy search reads the start node's id from Tag.
         Assert.Equal("0000000007", CType(lSelected.Tag, String))
