@@ -356,21 +356,21 @@ Friend Class SelUICtrlSelectionView
                         'Then Select the dropped node
                         'treenodes have the same tag as selitem -> same order changes are done to treenodes as well
 
-                        vSourceIndex = mTree.Nodes.IndexOf(vDestinationNode)
-                        vDestinationIndex = mTree.Nodes.IndexOf(vSourceNode)
+                        vDestinationIndex = mTree.Nodes.IndexOf(vDestinationNode)
+                        vSourceIndex = mTree.Nodes.IndexOf(vSourceNode)
 
-                        ' vSourceIndex holds the index of the node dropped below, and
-                        ' vDestinationIndex that of the dragged node. Dragged at 1 and dropped
+                        ' vDestinationIndex holds the index of the node dropped below, and
+                        ' vSourceIndex that of the dragged node. Dragged at 1 and dropped
                         ' below 4 gives Down by 4-1 = 3. Dragged at 4 and dropped below 1
                         ' gives Up by 4-1-1 = 2, so a drop below the node just before leaves
                         ' the count at 0, as do equal indexes.
-                        If vSourceIndex > vDestinationIndex Then
-                            vNoOfPositions = vSourceIndex - vDestinationIndex
+                        If vDestinationIndex > vSourceIndex Then
+                            vNoOfPositions = vDestinationIndex - vSourceIndex
                             vMove = SelUIItemMove.Down
                         End If
 
-                        If vDestinationIndex > vSourceIndex Then
-                            vNoOfPositions = vDestinationIndex - vSourceIndex
+                        If vSourceIndex > vDestinationIndex Then
+                            vNoOfPositions = vSourceIndex - vDestinationIndex
                             vMove = SelUIItemMove.Up
                             vNoOfPositions -= 1
                         End If
@@ -450,10 +450,10 @@ Friend Class SelUICtrlSelectionView
         If Not vSourceNodes Is Nothing AndAlso vSourceNodes.Length > 0 Then
             'get the node where this mouse is placed
             vToNode = CType(vSender.GetNodeAtPoint(vStartPosition), Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
-            Dim vSourceNode1 As Syncfusion.Windows.Forms.Tools.TreeNodeAdv = CType(vSourceNodes.GetValue(0), Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
-            If vSourceNode1.TreeView Is mTree Then
-                pCurrentSourceNode = CType(vSourceNode1, Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
-                vOk = CanDrop(CType(vSourceNode1, Syncfusion.Windows.Forms.Tools.TreeNodeAdv), vToNode)
+            Dim vSourceNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv = CType(vSourceNodes.GetValue(0), Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
+            If vSourceNode.TreeView Is mTree Then
+                pCurrentSourceNode = CType(vSourceNode, Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
+                vOk = CanDrop(CType(vSourceNode, Syncfusion.Windows.Forms.Tools.TreeNodeAdv), vToNode)
             End If
         End If
 

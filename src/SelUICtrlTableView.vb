@@ -323,7 +323,7 @@ Friend Class SelUICtrlTableView
 
 #Region "Event Handling"
 
-    Private Sub SelUICtrlValueTable_Resize(ByVal iSender As Object, ByVal iEvents As System.EventArgs) Handles MyBase.Resize
+    Private Sub SelUICtrlTableView_Resize(ByVal iSender As Object, ByVal iEvents As System.EventArgs) Handles MyBase.Resize
         ' Only a lone lead column is stretched; with attribute columns the widths stay fixed.
         If lvTableView.Columns.Count = 1 Then lvTableView.Columns(0).Width = Width - cBORDER_WIDTH
     End Sub

@@ -247,15 +247,15 @@ Friend Class SelUICtrlToolPersonalSelection
         End If
     End Sub
 
-    Private InDisplayFavoritiesOrHistory As Boolean
+    Private pInDisplayFavoritesOrHistory As Boolean
 
     Private Sub DisplayPersonalSelection()
         ' This guards against re-entry. A nested call while DisplayNodes runs is dropped, not
         ' queued.
-        If Not InDisplayFavoritiesOrHistory Then
-            InDisplayFavoritiesOrHistory = True
+        If Not pInDisplayFavoritesOrHistory Then
+            pInDisplayFavoritesOrHistory = True
             mView.DisplayNodes(pNodes, pAppendNodes, pParentNodeId)
-            InDisplayFavoritiesOrHistory = False
+            pInDisplayFavoritesOrHistory = False
         End If
     End Sub
 

@@ -144,15 +144,15 @@ Partial Friend Class SelUICtrlToolRanges
 		' OnDisplayModeChanged walks this collection, so InitViews must have run first.
 		pViewControls = New Collection
 
-		For Each ltempView As SelUIView In Controller.Views
-			cmbViews.Items.Add(ltempView)
+		For Each lView As SelUIView In Controller.Views
+			cmbViews.Items.Add(lView)
 
-			Select Case ltempView.ViewType
+			Select Case lView.ViewType
 				Case SelUIViewType.CustomRange
 					pViewRanges = New SelUICtrlRangeView()
 					AddViewCtrlToContainer(CType(pViewRanges, Control))
 			End Select
-		Next ltempView
+		Next lView
 	End Sub
 
 	Private Sub InitViewControls()
@@ -169,15 +169,15 @@ Partial Friend Class SelUICtrlToolRanges
 			mSelections = Controller.Context.Selections
 
 			If mSelections IsNot Nothing AndAlso mSelections.Count > 0 Then
-				Dim mCloneContext As ISelFullSelectedValue
+				Dim mClonedSelection As ISelFullSelectedValue
 				' Only the first existing selection is preloaded; any further entries are left
 				' out.
-				mCloneContext = CType(mSelections.Item(0).Clone, ISelFullSelectedValue)
+				mClonedSelection = CType(mSelections.Item(0).Clone, ISelFullSelectedValue)
 
 				Dim mFallbackSelections As ISelFullSelectedValues
 				mFallbackSelections = New SelSelectedValues("dummy")
 
-				mFallbackSelections.Add(mCloneContext)
+				mFallbackSelections.Add(mClonedSelection)
 
 				' The own value source validates only when it reports stsTrue, the default source
 				' only on stsFalse; with any other value or no source the selection is preloaded

@@ -271,13 +271,13 @@ Partial Friend Class SelUICtrlToolVariables
 	Private Sub OnVariableEdit()
 		' Edit and Delete are enabled only when exactly one row is selected, so the row is
 		' read at a fixed index.
-		Dim tempVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
+		Dim lVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
 		Controller.VariableEditor.SetRestrictions(False, False)
-		Controller.VariableEditor.EditVariableByUID(tempVariable.Uid)
-		Controller.VariableEditor.GetEditorResult(tempVariable.Uid, tempVariable.TechName, _
-												  tempVariable.VariableType, tempVariable.LongText, _
-												  tempVariable.IsContextFree, tempVariable.ParameterSelection, _
-												  tempVariable.IsDate, tempVariable.IsVersion)
+		Controller.VariableEditor.EditVariableByUID(lVariable.Uid)
+		Controller.VariableEditor.GetEditorResult(lVariable.Uid, lVariable.TechName, _
+												  lVariable.VariableType, lVariable.LongText, _
+												  lVariable.IsContextFree, lVariable.ParameterSelection, _
+												  lVariable.IsDate, lVariable.IsVersion)
 		mView.DisplayLoadingRow()
 		Controller.ClearVariables()
 		Controller.ClearCache()
@@ -285,12 +285,12 @@ Partial Friend Class SelUICtrlToolVariables
 	End Sub
 
 	Private Sub OnVariableDelete()
-		Dim tempVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
+		Dim lVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
 		Controller.VariableEditor.SetRestrictions(False, False)
 		' this might leave the current cached vars invalid, ex. if we auto unassigned some.
 		' so just clean up
 
-		If (Controller.VariableEditor.DeleteVariableByUID(tempVariable.Uid)) Then
+		If (Controller.VariableEditor.DeleteVariableByUID(lVariable.Uid)) Then
 			mView.DisplayLoadingRow()
 			Controller.ClearVariables()
 			Controller.ClearCache()

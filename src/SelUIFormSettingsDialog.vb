@@ -123,32 +123,32 @@ Public Class SelUIFormSettingsDialog
     End Sub
 
     Private Sub lsvSelectedAttributes_DragDrop(ByVal iSender As Object, ByVal iEvents As System.Windows.Forms.DragEventArgs) Handles lsvSelectedAttributes.DragDrop
-        Dim lSourceItemy As ListViewItem
-        Dim lTargetItemy As ListViewItem
+        Dim lSourceItem As ListViewItem
+        Dim lTargetItem As ListViewItem
         Dim lSourceIndex, lTargetIndex As Integer
         Dim lMoveCount As Integer = 0
         Dim lMode As SelUIItemMove = SelUIItemMove.Up
         Dim lPoint As Point
 
         If iEvents.Data.GetDataPresent("System.Windows.Forms.ListViewItem", False) Then
-            lSourceItemy = CType(iEvents.Data.GetData("System.Windows.Forms.ListViewItem"), System.Windows.Forms.ListViewItem)
-            If lSourceItemy IsNot Nothing Then
+            lSourceItem = CType(iEvents.Data.GetData("System.Windows.Forms.ListViewItem"), System.Windows.Forms.ListViewItem)
+            If lSourceItem IsNot Nothing Then
                 ' A row coming from the left list is added through OnMoveToRight, which works
                 ' on the left list's selection rather than on the dragged item.
-                If Not lSourceItemy.ListView Is lsvSelectedAttributes Then
+                If Not lSourceItem.ListView Is lsvSelectedAttributes Then
                     OnMoveToRight()
                     Exit Sub
                 End If
             End If
 
             lPoint = lsvSelectedAttributes.PointToClient(New Point(iEvents.X, iEvents.Y))
-            lTargetItemy = lsvSelectedAttributes.GetItemAt(lPoint.X, lPoint.Y)
+            lTargetItem = lsvSelectedAttributes.GetItemAt(lPoint.X, lPoint.Y)
             ' Dropping on empty space gives no target item and is ignored. Example: dragging
             ' row 4 onto row 1 gives Up by 3, while dropping a row on itself gives a count of
             ' 0 and no move.
-            If lTargetItemy IsNot Nothing And lSourceItemy IsNot Nothing Then
-                lTargetIndex = lsvSelectedAttributes.Items.IndexOf(lTargetItemy)
-                lSourceIndex = lsvSelectedAttributes.Items.IndexOf(lSourceItemy)
+            If lTargetItem IsNot Nothing And lSourceItem IsNot Nothing Then
+                lTargetIndex = lsvSelectedAttributes.Items.IndexOf(lTargetItem)
+                lSourceIndex = lsvSelectedAttributes.Items.IndexOf(lSourceItem)
                 If lTargetIndex > lSourceIndex Then
                     lMoveCount = lTargetIndex - lSourceIndex
                     lMode = SelUIItemMove.Down
@@ -158,7 +158,7 @@ Public Class SelUIFormSettingsDialog
                     lMode = SelUIItemMove.Up
                 End If
                 If lMoveCount > 0 Then
-                    MoveOnDrag(lSourceItemy, lMode, lMoveCount)
+                    MoveOnDrag(lSourceItem, lMode, lMoveCount)
                 End If
             End If
         End If

@@ -198,8 +198,8 @@ Friend Class SelUIToolPersonalSelectionController
         Return CreateTreeNodes(lHistory)
     End Function
     Private Function GetValueSetDetails(ByVal pReadParams As SelUIPersSelReadParams) As SelUITreeNodes
-        Dim lVsetKey As ISelPersonalValue = Me.GetPersonalValue(pReadParams.ParentNode)
-        Dim lDetails As ISelPersonalValues = Me.mContext.ValueSource.LoadFavouriteChildren(mContext.SelectionObject, SelUIUtil.GetFilterConditions(SelUIToolType.History, mContext), lVsetKey.ValueSetId)
+        Dim lValueSet As ISelPersonalValue = Me.GetPersonalValue(pReadParams.ParentNode)
+        Dim lDetails As ISelPersonalValues = Me.mContext.ValueSource.LoadFavouriteChildren(mContext.SelectionObject, SelUIUtil.GetFilterConditions(SelUIToolType.History, mContext), lValueSet.ValueSetId)
         ' Children take the expanded node's NodeID as their parent ID.
         Return CreateTreeNodes(lDetails, pReadParams.ParentNode.NodeID)
     End Function

@@ -235,10 +235,10 @@ Class SelUIToolVariablesController
            ' Variables are reloaded for the selection object on every read. Filtering also takes
            ' the date and version flags of the selection object into account.
            pValueSource.LoadVariables(mContext.SelectionObject)
-           Dim ltmpVariables As Sel.ISelVariables
-           ltmpVariables = SelUIUtil.FilterVariables(pReadParams.VarType, pReadParams.VarSelType, pValueSource.Variables, mContext.SelectionObject.IsDate, mContext.SelectionObject.IsVersion)
+           Dim lVariables As Sel.ISelVariables
+           lVariables = SelUIUtil.FilterVariables(pReadParams.VarType, pReadParams.VarSelType, pValueSource.Variables, mContext.SelectionObject.IsDate, mContext.SelectionObject.IsVersion)
            'filtering will be done later by the UI component itself
-           Return CreateTableRows(ltmpVariables)
+           Return CreateTableRows(lVariables)
        End Function
 
        ''' <summary>
