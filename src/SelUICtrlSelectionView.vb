@@ -449,11 +449,11 @@ Friend Class SelUICtrlSelectionView
 
         If Not vSourceNodes Is Nothing AndAlso vSourceNodes.Length > 0 Then
             'get the node where this mouse is placed
-            vToNode = CType(vSender.GetNodeAtPoint(vStartPosition), Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
+            vToNode = vSender.GetNodeAtPoint(vStartPosition)
             Dim vSourceNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv = CType(vSourceNodes.GetValue(0), Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
             If vSourceNode.TreeView Is mTree Then
-                pCurrentSourceNode = CType(vSourceNode, Syncfusion.Windows.Forms.Tools.TreeNodeAdv)
-                vOk = CanDrop(CType(vSourceNode, Syncfusion.Windows.Forms.Tools.TreeNodeAdv), vToNode)
+                pCurrentSourceNode = vSourceNode
+                vOk = CanDrop(vSourceNode, vToNode)
             End If
         End If
 

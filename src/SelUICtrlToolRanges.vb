@@ -150,7 +150,7 @@ Partial Friend Class SelUICtrlToolRanges
 			Select Case lView.ViewType
 				Case SelUIViewType.CustomRange
 					pViewRanges = New SelUICtrlRangeView()
-					AddViewCtrlToContainer(CType(pViewRanges, Control))
+					AddViewCtrlToContainer(pViewRanges)
 			End Select
 		Next lView
 	End Sub

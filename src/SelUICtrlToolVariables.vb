@@ -334,7 +334,7 @@ Partial Friend Class SelUICtrlToolVariables
 				' save current selection
 				pVarHierValues = pVarHierSelector.Selections
 
-				Dim selValue As selector.api.ISelFullSelectedValue = CType(pVarHierValues.Item(0), api.ISelFullSelectedValue)
+				Dim selValue As selector.api.ISelFullSelectedValue = pVarHierValues.Item(0)
 
 				' check that we got one value selected
 				If (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsHighKey) AndAlso (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsBoth) Then
