@@ -252,7 +252,7 @@ Friend Class SelUICtrlSelectionView
     Private Sub GetSelectionItemNodes(ByVal iItems As SelUISelection, _
                                       ByVal iTreeNodes As Syncfusion.Windows.Forms.Tools.TreeNodeAdvCollection, _
                                       ByVal iItemNodes As Syncfusion.Windows.Forms.Tools.TreeNodeAdvCollection)
-        Dim vTreeNode As New Syncfusion.Windows.Forms.Tools.TreeNodeAdv
+        Dim vTreeNode As Syncfusion.Windows.Forms.Tools.TreeNodeAdv
         ' A null or empty iItems adds nothing. Only the given level is searched; child nodes
         ' are not visited.
         If Not iItems Is Nothing AndAlso iItems.Count <> 0 Then

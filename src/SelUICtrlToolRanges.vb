@@ -100,10 +100,7 @@ Partial Friend Class SelUICtrlToolRanges
 	End Sub
 
 	Private Sub OnViewChanged()
-		Dim mView As SelUIView
-		mView = CType(cmbViews.SelectedItem, SelUIView)
-
-		Controller.CurrentView = mView
+		Controller.CurrentView = CType(cmbViews.SelectedItem, SelUIView)
 	End Sub
 
 	''' <summary>

@@ -59,8 +59,7 @@ Partial Friend Class SelUICtrlToolVariables
 
 	' Returns the selection indicated by the tool
 	Public Overrides Function GetCurrentSelection(ByRef eErrorValues As ISelFullSelectedValues) As SelUISelection
-		Dim rows As SelUITableRows = mView.SelectedRows
-		Return Controller.GetSelectionFromTableRows(rows)
+		Return Controller.GetSelectionFromTableRows(mView.SelectedRows)
 	End Function
 
 	Protected Overrides Sub InitFromController()
@@ -234,8 +233,7 @@ Partial Friend Class SelUICtrlToolVariables
 	Private Sub InitViewControl()
 		mView = New SelUICtrlTableView()
 		mView.AllowMultipleSelection = Controller.AllowMultiSelection
-		Dim tempTitleColumn As New SelUITableColumn(String.Empty, SELTexts.Name)
-		mView.SetColumns(tempTitleColumn, Nothing)
+		mView.SetColumns(New SelUITableColumn(String.Empty, SELTexts.Name), Nothing)
 		mView.Dock = DockStyle.Fill
 		' Assigning the WithEvents field mView connects the mView Handles clauses in this
 		' class. A new view replaces the old one only if this method runs again.
@@ -339,7 +337,6 @@ Partial Friend Class SelUICtrlToolVariables
 				' check that we got one value selected
 				If (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsHighKey) AndAlso (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsBoth) Then
 
-					selValue = Nothing
 					' no value selected, do nothing
 					Return
 

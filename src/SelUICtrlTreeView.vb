@@ -272,9 +272,7 @@ Friend Class SelUICtrlTreeView
     End Function
 
     Private Function HasDummyChild(ByVal pParent As TreeNodeAdv) As Boolean
-        Dim dummy As TreeNodeAdv = Me.GetDummyChild(pParent)
-
-        Return Not dummy Is Nothing
+        Return Not Me.GetDummyChild(pParent) Is Nothing
     End Function
 
     Private Sub AddDummyChild(ByVal pParent As TreeNodeAdv)

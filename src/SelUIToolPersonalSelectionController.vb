@@ -225,7 +225,6 @@ Friend Class SelUIToolPersonalSelectionController
         Dim lNodeID As String
         Dim lParentID As String
         Dim lIsLeafNode As Boolean
-        Dim lAddedNode As ISelUITreeNode
         ' A Nothing collection leaves lCount at 0, so the result is an empty node collection,
         ' never Nothing.
         If (Not lPersValues Is Nothing) Then
@@ -243,7 +242,7 @@ Friend Class SelUIToolPersonalSelectionController
                 ' Only value sets (LowFlag Selection) are non-leaf nodes, and only they can be
                 ' expanded through GetPersonalSelectionDetails.
                 lIsLeafNode = Not (lItem.LowFlag = SELTPersValFlag.Selection)
-                lAddedNode = lNodes.Add(New SelUITreeNode(lNewSelItem, lNodeID, lParentID, lIsLeafNode))
+                lNodes.Add(New SelUITreeNode(lNewSelItem, lNodeID, lParentID, lIsLeafNode))
                 sNodeID = sNodeID + 1
             End If
         Next

@@ -274,7 +274,6 @@ Friend Class SelUIToolRangesController
 	End Sub
 
 	Private Function CreateSelectionRowFromTag(pTag As Object) As ISelFullSelectedValue
-		Dim lResultValue As ISelFullSelectedValue
 		If (pTag Is Nothing) Then
 			CreateSelectionRowFromTag = Nothing
 			Exit Function
@@ -282,8 +281,7 @@ Friend Class SelUIToolRangesController
 		' Only variable tags turn into a selection value. Any other tag, or no tag, yields
 		' Nothing.
 		If TypeOf pTag Is ISelVariable Then
-			lResultValue = SELConvert.ToSelectedValue(CType(pTag, ISelVariable), Nothing, mContext.SelectionObject, SELTOperatorType.SELCOperatorTypeEqual, SELTSignType.SELCSignTypeInclude)
-			CreateSelectionRowFromTag = lResultValue
+			CreateSelectionRowFromTag = SELConvert.ToSelectedValue(CType(pTag, ISelVariable), Nothing, mContext.SelectionObject, SELTOperatorType.SELCOperatorTypeEqual, SELTSignType.SELCSignTypeInclude)
 		Else
 			CreateSelectionRowFromTag = Nothing
 		End If

@@ -81,9 +81,7 @@ Class SelUIToolVariablesController
 
            ' Only the Variables kind is filled. Other kinds return an entry without a table
            ' result, which NotifyUIWithDataIfNeeded then ignores.
-           Dim lKind As SelUIDataType = pReadParams.DataType
-
-           Select Case lKind
+           Select Case pReadParams.DataType
                Case SelUIDataType.Variables
                    lCacheEntry.TableDataResult = GetVariables(pReadParams.VariablesReadParams)
            End Select
@@ -196,8 +194,7 @@ Class SelUIToolVariablesController
            ' positive.
            If mContext.SelectionObject.IsHierarchyActive Then
                'This is only for Variables selection components
-               Dim lSelObject As Sel.ISelInfoObject = mContext.SelectionObject
-               SelUIUtil.GetBestMatchedHierarchy(lSelObject.ActiveHierarchy, mContext.SelectionObject.Hierarchies, mContext.ValueSource)
+               SelUIUtil.GetBestMatchedHierarchy(mContext.SelectionObject.ActiveHierarchy, mContext.SelectionObject.Hierarchies, mContext.ValueSource)
                pHierarchies.Add(CreateHierarchy(mContext.SelectionObject.ActiveHierarchy))
                pDefaultHierarchyValue = SelUIUtil.ToHierarchySelectionValue(mContext.SelectionObject.ActiveHierarchy, mContext.SelectionObject, False)
            Else
