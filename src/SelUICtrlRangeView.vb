@@ -81,10 +81,10 @@ Friend Class SelUICtrlRangeView
 
             pDisplayMode = pMode
 
-            Dim pPresentation As SELTPresentation = SelUIUtil.ToPresentationType(pMode)
+            Dim lPresentation As SELTPresentation = SelUIUtil.ToPresentationType(pMode)
 
-            pCtrlLowValSelector.ChangeDisplayFormat(pPresentation)
-            pCtrlHighValSelector.ChangeDisplayFormat(pPresentation)
+            pCtrlLowValSelector.ChangeDisplayFormat(lPresentation)
+            pCtrlHighValSelector.ChangeDisplayFormat(lPresentation)
 
         End If
 
@@ -164,14 +164,14 @@ Friend Class SelUICtrlRangeView
                 End If
 
                 ' set operator visual
-                Dim pOp As SELTOperatorType = SELConvert.ToOperatorType(lSelection.ValueOperator)
+                Dim lOperatorType As SELTOperatorType = SELConvert.ToOperatorType(lSelection.ValueOperator)
                 ' Selects the first combo item of that operator type; if none matches, the
                 ' current selection stays.
-                Dim pOperator As SelUIOperator
+                Dim lOperator As SelUIOperator
 
-                For Each pOperator In Me.cmbOperators.Items
-                    If pOperator.OperatorType = pOp Then
-                        Me.cmbOperators.SelectedItem = pOperator
+                For Each lOperator In Me.cmbOperators.Items
+                    If lOperator.OperatorType = lOperatorType Then
+                        Me.cmbOperators.SelectedItem = lOperator
                         Exit For
                     End If
                 Next
