@@ -59,8 +59,7 @@ Partial Friend Class SelUICtrlToolVariables
 
 	' Returns the selection indicated by the tool
 	Public Overrides Function GetCurrentSelection(ByRef eErrorValues As ISelFullSelectedValues) As SelUISelection
-		Dim rows As SelUITableRows = mView.SelectedRows
-		Return Controller.GetSelectionFromTableRows(rows)
+		Return Controller.GetSelectionFromTableRows(mView.SelectedRows)
 	End Function
 
 	Protected Overrides Sub InitFromController()
@@ -234,8 +233,7 @@ Partial Friend Class SelUICtrlToolVariables
 	Private Sub InitViewControl()
 		mView = New SelUICtrlTableView()
 		mView.AllowMultipleSelection = Controller.AllowMultiSelection
-		Dim tempTitleColumn As New SelUITableColumn(String.Empty, SELTexts.Name)
-		mView.SetColumns(tempTitleColumn, Nothing)
+		mView.SetColumns(New SelUITableColumn(String.Empty, SELTexts.Name), Nothing)
 		mView.Dock = DockStyle.Fill
 		' Assigning the WithEvents field mView connects the mView Handles clauses in this
 		' class. A new view replaces the old one only if this method runs again.
@@ -271,13 +269,13 @@ Partial Friend Class SelUICtrlToolVariables
 	Private Sub OnVariableEdit()
 		' Edit and Delete are enabled only when exactly one row is selected, so the row is
 		' read at a fixed index.
-		Dim tempVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
+		Dim lVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
 		Controller.VariableEditor.SetRestrictions(False, False)
-		Controller.VariableEditor.EditVariableByUID(tempVariable.Uid)
-		Controller.VariableEditor.GetEditorResult(tempVariable.Uid, tempVariable.TechName, _
-												  tempVariable.VariableType, tempVariable.LongText, _
-												  tempVariable.IsContextFree, tempVariable.ParameterSelection, _
-												  tempVariable.IsDate, tempVariable.IsVersion)
+		Controller.VariableEditor.EditVariableByUID(lVariable.Uid)
+		Controller.VariableEditor.GetEditorResult(lVariable.Uid, lVariable.TechName, _
+												  lVariable.VariableType, lVariable.LongText, _
+												  lVariable.IsContextFree, lVariable.ParameterSelection, _
+												  lVariable.IsDate, lVariable.IsVersion)
 		mView.DisplayLoadingRow()
 		Controller.ClearVariables()
 		Controller.ClearCache()
@@ -285,12 +283,12 @@ Partial Friend Class SelUICtrlToolVariables
 	End Sub
 
 	Private Sub OnVariableDelete()
-		Dim tempVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
+		Dim lVariable As ISelVariable = CType(mView.SelectedRows.Item(1).Tag, ISelVariable)
 		Controller.VariableEditor.SetRestrictions(False, False)
 		' this might leave the current cached vars invalid, ex. if we auto unassigned some.
 		' so just clean up
 
-		If (Controller.VariableEditor.DeleteVariableByUID(tempVariable.Uid)) Then
+		If (Controller.VariableEditor.DeleteVariableByUID(lVariable.Uid)) Then
 			mView.DisplayLoadingRow()
 			Controller.ClearVariables()
 			Controller.ClearCache()
@@ -334,12 +332,11 @@ Partial Friend Class SelUICtrlToolVariables
 				' save current selection
 				pVarHierValues = pVarHierSelector.Selections
 
-				Dim selValue As selector.api.ISelFullSelectedValue = CType(pVarHierValues.Item(0), api.ISelFullSelectedValue)
+				Dim selValue As selector.api.ISelFullSelectedValue = pVarHierValues.Item(0)
 
 				' check that we got one value selected
 				If (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsHighKey) AndAlso (Not selValue.HierNameFlag = SELTLowHighFlag.FlagIsBoth) Then
 
-					selValue = Nothing
 					' no value selected, do nothing
 					Return
 

@@ -198,8 +198,8 @@ Friend Class SelUIToolPersonalSelectionController
         Return CreateTreeNodes(lHistory)
     End Function
     Private Function GetValueSetDetails(ByVal pReadParams As SelUIPersSelReadParams) As SelUITreeNodes
-        Dim lVsetKey As ISelPersonalValue = Me.GetPersonalValue(pReadParams.ParentNode)
-        Dim lDetails As ISelPersonalValues = Me.mContext.ValueSource.LoadFavouriteChildren(mContext.SelectionObject, SelUIUtil.GetFilterConditions(SelUIToolType.History, mContext), lVsetKey.ValueSetId)
+        Dim lValueSet As ISelPersonalValue = Me.GetPersonalValue(pReadParams.ParentNode)
+        Dim lDetails As ISelPersonalValues = Me.mContext.ValueSource.LoadFavouriteChildren(mContext.SelectionObject, SelUIUtil.GetFilterConditions(SelUIToolType.History, mContext), lValueSet.ValueSetId)
         ' Children take the expanded node's NodeID as their parent ID.
         Return CreateTreeNodes(lDetails, pReadParams.ParentNode.NodeID)
     End Function
@@ -225,7 +225,6 @@ Friend Class SelUIToolPersonalSelectionController
         Dim lNodeID As String
         Dim lParentID As String
         Dim lIsLeafNode As Boolean
-        Dim lAddedNode As ISelUITreeNode
         ' A Nothing collection leaves lCount at 0, so the result is an empty node collection,
         ' never Nothing.
         If (Not lPersValues Is Nothing) Then
@@ -243,7 +242,7 @@ Friend Class SelUIToolPersonalSelectionController
                 ' Only value sets (LowFlag Selection) are non-leaf nodes, and only they can be
                 ' expanded through GetPersonalSelectionDetails.
                 lIsLeafNode = Not (lItem.LowFlag = SELTPersValFlag.Selection)
-                lAddedNode = lNodes.Add(New SelUITreeNode(lNewSelItem, lNodeID, lParentID, lIsLeafNode))
+                lNodes.Add(New SelUITreeNode(lNewSelItem, lNodeID, lParentID, lIsLeafNode))
                 sNodeID = sNodeID + 1
             End If
         Next
