@@ -495,7 +495,7 @@ Friend Class SelUICtrlTableView
 
         ' Ctrl+A selects all, and so does Ctrl+NumPad1. Each item that changes raises
         ' SelectedIndexChanged, so SelectedRowsChanged may fire once per item.
-        If ((iEvents.KeyCode = Keys.A AndAlso iEvents.Control) Or (iEvents.KeyCode = Keys.NumPad1 AndAlso iEvents.Control)) Then
+        If iEvents.Control AndAlso (iEvents.KeyCode = Keys.A Or iEvents.KeyCode = Keys.NumPad1) Then
             SelectAllItems()
         End If
 
